@@ -26,10 +26,11 @@ namespace std
         public static unsafe void Reset(StringBuffer* buffer)
         {
             // A capacity of 8 or more means the data lives on the heap, so the pointer at offset 0
-            // must be freed before resetting to the inline state.
+            // (a whole pointer, 8 bytes under 64 bits) must be freed before resetting to the inline
+            // state.
             if (8u <= (uint)(*(int*)((byte*)buffer + 20)))
             {
-                Module1.delete((void*)*(int*)buffer);
+                Module1.delete(*(void**)buffer);
             }
             *(int*)((byte*)buffer + 20) = 7;
             *(int*)((byte*)buffer + 16) = 0;

@@ -1,5 +1,7 @@
 using std;
 using System;
+using System.Collections.Generic;
+using System.IO;
 using System.Runtime.ExceptionServices;
 using System.Runtime.InteropServices;
 
@@ -88,6 +90,98 @@ namespace Welbetor.FM.FMHCSyncToolLib
                 Module1.delete((void*) _ptr);
             }
             return fmTagMode;
+        }
+
+        ///<summary>
+        ///FieldMate's install folder; empty when FieldMate is not installed.
+        ///</summary>
+        public string GetFMInstallPath()
+        {
+            CFMHCUsingDBUtility usingDbUtility;
+            return Module1.GetFMInstallPath(&usingDbUtility);
+        }
+
+        ///<summary>
+        ///FieldMate's DB folder of the install folder _fmPath.
+        ///</summary>
+        public string GetFMDBPath(string _fmPath)
+        {
+            CFMHCUsingDBUtility usingDbUtility;
+            return Module1.GetFMDBPath(&usingDbUtility, _fmPath);
+        }
+
+        ///<summary>
+        ///Folders and DeviceInfo.ini of a DB record.
+        ///</summary>
+        public string GetDTMPath(string _dbPath, string _protocolType, int _manufactureId, int _deviceType, int _deviceRevision, string _dbKey)
+        {
+            return Path.Combine(Module1.GetRecordPath(_dbPath, _protocolType, _manufactureId, _deviceType, _deviceRevision, _dbKey), "DTM");
+        }
+
+        public string GetFMPath(string _dbPath, string _protocolType, int _manufactureId, int _deviceType, int _deviceRevision, string _dbKey)
+        {
+            return Path.Combine(Module1.GetRecordPath(_dbPath, _protocolType, _manufactureId, _deviceType, _deviceRevision, _dbKey), "FM");
+        }
+
+        public string GetPMPath(string _dbPath, string _protocolType, int _manufactureId, int _deviceType, int _deviceRevision, string _dbKey)
+        {
+            return Path.Combine(Module1.GetRecordPath(_dbPath, _protocolType, _manufactureId, _deviceType, _deviceRevision, _dbKey), "PM");
+        }
+
+        public string GetDeviceInfoPath(string _dbPath, string _protocolType, int _manufactureId, int _deviceType, int _deviceRevision, string _dbKey)
+        {
+            return Path.Combine(Module1.GetRecordPath(_dbPath, _protocolType, _manufactureId, _deviceType, _deviceRevision, _dbKey), "DeviceInfo.ini");
+        }
+
+        ///<summary>
+        ///Vendor names by manufacturer ID, and a vendor's device names by device type.
+        ///</summary>
+        public Dictionary<int, string> GetVendorList()
+        {
+            CFMHCUsingDBUtility usingDbUtility;
+            return Module1.GetVendorList(&usingDbUtility);
+        }
+
+        public Dictionary<int, string> GetDeviceList(int _manufactureId)
+        {
+            CFMHCUsingDBUtility usingDbUtility;
+            return Module1.GetDeviceList(&usingDbUtility, _manufactureId);
+        }
+
+        ///<summary>
+        ///The symbol file of a device, whether it exists or not.
+        ///</summary>
+        public string GetSymbolFileName(int _manufactureId, int _deviceType, int _deviceRevision)
+        {
+            CFMHCUsingDBUtility usingDbUtility;
+            return Module1.GetSymbolFileName(&usingDbUtility, _manufactureId, _deviceType, _deviceRevision);
+        }
+
+        ///<summary>
+        ///The folder of a device's pictures, whether it exists or not.
+        ///</summary>
+        public string GetPictureFolderPath(string _protocolType, int _manufactureId, int _deviceType)
+        {
+            CFMHCUsingDBUtility usingDbUtility;
+            return Module1.GetPictureFolderPath(&usingDbUtility, _protocolType, _manufactureId, _deviceType);
+        }
+
+        ///<summary>
+        ///FieldMate's device ID of a HART device, in hexadecimal.
+        ///</summary>
+        public string MakeDeviceIDWithFM(ushort _hartProtocolRev, ushort _manufactureId, ushort _deviceType, uint _deviceId)
+        {
+            CFMHCUsingDBUtility usingDbUtility;
+            return Module1.MakeDeviceIDWithFM(&usingDbUtility, _hartProtocolRev, _manufactureId, _deviceType, _deviceId);
+        }
+
+        ///<summary>
+        ///The name FieldMate shows for a HART device under the tag mode _tagMode.
+        ///</summary>
+        public string GetExtendedTag(int _tagMode, int _hartRev, string _deviceTag, string _descriptor, string _message, string _longTag)
+        {
+            CFMHCUsingDBUtility usingDbUtility;
+            return Module1.GetExtendedTag(&usingDbUtility, _tagMode, _hartRev, _deviceTag, _descriptor, _message, _longTag);
         }
 
         [HandleProcessCorruptedStateExceptions]

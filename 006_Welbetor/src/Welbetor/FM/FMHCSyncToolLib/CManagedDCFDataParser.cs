@@ -14,6 +14,16 @@ namespace Welbetor.FM.FMHCSyncToolLib
     {
         private CDCFDataParser* m_dataParser;
 
+        public CManagedDCFDataParser()
+        {
+            m_dataParser = Module1.ConstructCDCFDataParser((CDCFDataParser*)Module1.@new((uint)sizeof(CDCFDataParser)));
+        }
+
+        ~CManagedDCFDataParser()
+        {
+            Dispose(false);
+        }
+
         public virtual CManagedDCFDataValue[] GetData()
         {
             NativeDataVector* dcfDataValues = Module1.ReadDCF(m_dataParser);
@@ -160,6 +170,66 @@ namespace Welbetor.FM.FMHCSyncToolLib
             Module1.SetDCFHARTProtocolRev(this.m_dataParser, _hartRev);
         }
 
+        public string GetProtocolType()
+        {
+            return Module1.GetDCFProtocolType(this.m_dataParser);
+        }
+
+        public void SetProtocolType(string _protocolType)
+        {
+            Module1.SetDCFProtocolType(this.m_dataParser, _protocolType);
+        }
+
+        public string GetDeviceTag()
+        {
+            return Module1.GetDCFDeviceTag(this.m_dataParser);
+        }
+
+        public void SetDeviceTag(string _deviceTag)
+        {
+            Module1.SetDCFDeviceTag(this.m_dataParser, _deviceTag);
+        }
+
+        public string GetDeviceLongTag()
+        {
+            return Module1.GetDCFDeviceLongTag(this.m_dataParser);
+        }
+
+        public void SetDeviceLongTag(string _deviceLongTag)
+        {
+            Module1.SetDCFDeviceLongTag(this.m_dataParser, _deviceLongTag);
+        }
+
+        public string GetHARTDescriptor()
+        {
+            return Module1.GetDCFHARTDescriptor(this.m_dataParser);
+        }
+
+        public void SetHARTDescriptor(string _descriptor)
+        {
+            Module1.SetDCFHARTDescriptor(this.m_dataParser, _descriptor);
+        }
+
+        public string GetHARTMessage()
+        {
+            return Module1.GetDCFHARTMessage(this.m_dataParser);
+        }
+
+        public void SetHARTMessage(string _message)
+        {
+            Module1.SetDCFHARTMessage(this.m_dataParser, _message);
+        }
+
+        public string GetDDFileName()
+        {
+            return Module1.GetDCFDDFileName(this.m_dataParser);
+        }
+
+        public void SetDDFileName(string _ddFileName)
+        {
+            Module1.SetDCFDDFileName(this.m_dataParser, _ddFileName);
+        }
+
         public int GetDataCount()
         {
             // Reads the data again each time and only counts it, so any wrappers already handed
@@ -189,10 +259,17 @@ namespace Welbetor.FM.FMHCSyncToolLib
 
         private void DisposeManaged()
         {
+            DisposeUnmanaged();
         }
 
         private void DisposeUnmanaged()
         {
+            if (m_dataParser != null)
+            {
+                Module1.DestructCDCFDataParser(m_dataParser);
+                Module1.delete(m_dataParser);
+                m_dataParser = null;
+            }
         }
 
         [HandleProcessCorruptedStateExceptions]

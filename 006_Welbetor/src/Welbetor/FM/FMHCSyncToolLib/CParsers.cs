@@ -14,6 +14,71 @@ namespace Welbetor.FM.FMHCSyncToolLib
     {
         private CFMDTMTxtDataParser* m_dataParser;
 
+        public CManagedDBTxtDataParser()
+        {
+            m_dataParser = Module1.ConstructCFMDTMTxtDataParser((CFMDTMTxtDataParser*)Module1.@new((uint)sizeof(CFMDTMTxtDataParser)));
+        }
+
+        ~CManagedDBTxtDataParser()
+        {
+            Dispose(false);
+        }
+
+        public IFMHCSyncDataParser* GetUnManagedPointer()
+        {
+            return (IFMHCSyncDataParser*)this.m_dataParser;
+        }
+
+        public string GetFileExtension()
+        {
+            return ".txt";
+        }
+
+        public string GetReason()
+        {
+            return Module1.GetReason(this.m_dataParser);
+        }
+
+        public void SetReason(string _value)
+        {
+            Module1.SetReason(this.m_dataParser, _value);
+        }
+
+        public string GetDTMName()
+        {
+            return Module1.GetDTMName(this.m_dataParser);
+        }
+
+        public void SetDTMName(string _value)
+        {
+            Module1.SetDTMName(this.m_dataParser, _value);
+        }
+
+        public string GetDTMVendor()
+        {
+            return Module1.GetDTMVendor(this.m_dataParser);
+        }
+
+        public void SetDTMVendor(string _value)
+        {
+            Module1.SetDTMVendor(this.m_dataParser, _value);
+        }
+
+        public string GetDTMVersion()
+        {
+            return Module1.GetDTMVersion(this.m_dataParser);
+        }
+
+        public void SetDTMVersion(string _value)
+        {
+            Module1.SetDTMVersion(this.m_dataParser, _value);
+        }
+
+        public void SetDTMGuid(string _value)
+        {
+            Module1.SetDTMGuid(this.m_dataParser, _value);
+        }
+
         public virtual void SetData(
           CManagedDBTxtDeviceData _deviceData,
           CManagedDBTxtParameterData[] _parameterArray,
@@ -88,10 +153,17 @@ namespace Welbetor.FM.FMHCSyncToolLib
 
         private void DisposeManaged()
         {
+            DisposeUnmanaged();
         }
 
         private void DisposeUnmanaged()
         {
+            if (m_dataParser != null)
+            {
+                Module1.DestructCFMDTMTxtDataParser(m_dataParser);
+                Module1.delete(m_dataParser);
+                m_dataParser = null;
+            }
         }
     }
 
@@ -101,6 +173,31 @@ namespace Welbetor.FM.FMHCSyncToolLib
   public unsafe class CManagedDBXmlDataParser : IManagedFMHCSyncDataParser, IDisposable
   {
     private CFMDTMXmlDataParser* m_dataParser;
+
+        public CManagedDBXmlDataParser()
+        {
+            m_dataParser = Module1.ConstructCFMDTMXmlDataParser((CFMDTMXmlDataParser*)Module1.@new((uint)sizeof(CFMDTMXmlDataParser)));
+        }
+
+        ~CManagedDBXmlDataParser()
+        {
+            Dispose(false);
+        }
+
+        public IFMHCSyncDataParser* GetUnManagedPointer()
+        {
+            return (IFMHCSyncDataParser*)this.m_dataParser;
+        }
+
+        public string GetFileExtension()
+        {
+            return ".xml";
+        }
+
+        public void SetXml(string _value)
+        {
+            Module1.SetXml(this.m_dataParser, _value);
+        }
 
     public virtual void SetData(
       CManagedDBXmlDeviceData _deviceData,
@@ -171,10 +268,17 @@ namespace Welbetor.FM.FMHCSyncToolLib
 
         private void DisposeManaged()
         {
+            DisposeUnmanaged();
         }
 
         private void DisposeUnmanaged()
         {
+            if (m_dataParser != null)
+            {
+                Module1.DestructCFMDTMXmlDataParser(m_dataParser);
+                Module1.delete(m_dataParser);
+                m_dataParser = null;
+            }
         }
     }
 
@@ -320,6 +424,61 @@ namespace Welbetor.FM.FMHCSyncToolLib
   public unsafe class CManagedUDtmDataParser : IManagedFMHCSyncDataParser, IDisposable
   {
     private CFMUDTMDnsDataParser* m_dataParser;
+
+        public CManagedUDtmDataParser()
+        {
+            m_dataParser = Module1.ConstructCFMUDTMDnsDataParser((CFMUDTMDnsDataParser*)Module1.@new((uint)sizeof(CFMUDTMDnsDataParser)));
+        }
+
+        ~CManagedUDtmDataParser()
+        {
+            Dispose(false);
+        }
+
+        public string GetFileExtension()
+        {
+            return ".dns";
+        }
+
+        public void SetWorkSpaceFolderPath(string _folderPath)
+        {
+            Module1.SetWorkSpaceFolderPath(this.m_dataParser, _folderPath);
+        }
+
+        public string GetProtocolType()
+        {
+            return Module1.GetDNSProtocolType(this.m_dataParser);
+        }
+
+        public string GetDeviceTag()
+        {
+            return Module1.GetDNSDeviceTag(this.m_dataParser);
+        }
+
+        public string GetDTMName()
+        {
+            return Module1.GetDTMName(this.m_dataParser);
+        }
+
+        public string GetDTMVendor()
+        {
+            return Module1.GetDTMVendor(this.m_dataParser);
+        }
+
+        public string GetDTMRevision()
+        {
+            return Module1.GetDTMRevision(this.m_dataParser);
+        }
+
+        public string GetDTMGuid()
+        {
+            return Module1.GetDTMGuid(this.m_dataParser);
+        }
+
+        public string GetXmlData()
+        {
+            return Module1.GetXmlData(this.m_dataParser);
+        }
 
     public virtual CManagedUDtmDataValue[] GetData()
     {
@@ -473,10 +632,17 @@ namespace Welbetor.FM.FMHCSyncToolLib
 
         private void DisposeManaged()
         {
+            DisposeUnmanaged();
         }
 
         private void DisposeUnmanaged()
         {
+            if (m_dataParser != null)
+            {
+                Module1.DestructCFMUDTMDnsDataParser(m_dataParser);
+                Module1.delete(m_dataParser);
+                m_dataParser = null;
+            }
         }
 
         [HandleProcessCorruptedStateExceptions]

@@ -10,5 +10,7 @@ namespace Welbetor.FM.FMHCSyncToolLib
         int Read(IManagedFMHCSyncDataParser _dataParser);
         int Read(string _fileName);
         int Write(string _fileName);
+
+        unsafe IFMHCSyncDataParser* GetUnManagedPointer();
     }
 }
