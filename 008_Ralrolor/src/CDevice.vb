@@ -120,7 +120,7 @@ Public Class CDevice
     ''' Object Initialization
     ''' </summary>
     ''' <remarks></remarks>
-    Private Sub Init()
+    Protected Sub Init()
         _NetworkAddress = 240
         _Name = ""
         _StackSN = ""
@@ -153,7 +153,7 @@ Public Class CDevice
     ''' </summary>
     ''' <remarks>All communications and data sampling will be interrupted; no data will be
     ''' lost until the next sampling event but cannot be recovered once lost.</remarks>
-    <ComVisible(True)> Public Sub Reset() Implements IDevice.Reset
+    <ComVisible(True)> Public Overridable Sub Reset() Implements IDevice.Reset
         ' Every module other than the ComBridge, matched by module address, is reset first.
         ' The ComBridge is reset only after the loop.
         For Each mod1 As CModule In _Modules
@@ -177,7 +177,7 @@ Public Class CDevice
     ''' terminator</returns>
     ''' <remarks>GET: each time this property is read, a network query will be performed.
     ''' SET: any changes are immediately persisted to non-volatile memory (EEPROM).</remarks>
-    Public Property Name() As <MarshalAs(UnmanagedType.AnsiBStr)> String Implements IDevice.Name
+    Public Overridable Property Name() As <MarshalAs(UnmanagedType.AnsiBStr)> String Implements IDevice.Name
         Get
             ' The lock is held across both the query and the cache update.
             Using lock = _ParentCommunicator.commuLock.Lock
@@ -204,7 +204,7 @@ Public Class CDevice
     ''' terminator</returns>
     ''' <remarks>GET: each time this property is read, a network query will be performed.
     ''' SET: not allowed for this Class instance at runtime.</remarks>
-    Public ReadOnly Property StackSN() As <MarshalAs(UnmanagedType.AnsiBStr)> String Implements IDevice.StackSN
+    Public Overridable ReadOnly Property StackSN() As <MarshalAs(UnmanagedType.AnsiBStr)> String Implements IDevice.StackSN
         Get
             Using lock = _ParentCommunicator.commuLock.Lock
                 ' This refreshes _StackSN, which CompareTo sorts on.
@@ -222,7 +222,7 @@ Public Class CDevice
     ''' <returns>A well-formed ASCII string of up to 16 characters, not counting the null
     ''' terminator</returns>
     ''' <remarks>GET: each time this property is read, a network query will be performed.</remarks>
-    Public ReadOnly Property FirmwareSuiteRev() As <MarshalAs(UnmanagedType.AnsiBStr)> String Implements IDevice.FirmwareSuiteRev
+    Public Overridable ReadOnly Property FirmwareSuiteRev() As <MarshalAs(UnmanagedType.AnsiBStr)> String Implements IDevice.FirmwareSuiteRev
         Get
             Using lock = _ParentCommunicator.commuLock.Lock
                 Return CStr(_ComBridgeModule.EXGetInfoModule(EXGetInfoModuleOp.FirmwareSuiteRev))
@@ -238,7 +238,7 @@ Public Class CDevice
     ''' <returns>A well-formed ASCII string of up to 16 characters, not counting the null
     ''' terminator</returns>
     ''' <remarks>GET: each time this property is read, a network query will be performed.</remarks>
-    Public ReadOnly Property ProductName() As <MarshalAs(UnmanagedType.AnsiBStr)> String Implements IDevice.ProductName
+    Public Overridable ReadOnly Property ProductName() As <MarshalAs(UnmanagedType.AnsiBStr)> String Implements IDevice.ProductName
         Get
             Using lock = _ParentCommunicator.commuLock.Lock
                 ' This refreshes _ProductName, the first key CompareTo sorts on.
@@ -256,7 +256,7 @@ Public Class CDevice
     ''' <returns>A well-formed ASCII string of up to 16 characters, not counting the null
     ''' terminator</returns>
     ''' <remarks>GET: each time this property is read, a network query will be performed.</remarks>
-    Friend ReadOnly Property ProductID() As <MarshalAs(UnmanagedType.AnsiBStr)> String
+    Friend Overridable ReadOnly Property ProductID() As <MarshalAs(UnmanagedType.AnsiBStr)> String
         Get
             Using lock = _ParentCommunicator.commuLock.Lock
                 _ProductID = _ComBridgeModule.EXGetProductID()
@@ -272,7 +272,7 @@ Public Class CDevice
     ''' <returns>A well-accessible CModule instance.</returns>
     ''' <remarks>GET: each time this property is read, a network query will be performed.
     ''' Always returns a cached value after an initial network query.</remarks>
-    Public ReadOnly Property ComBridgeModule() As CModule Implements IDevice.ComBridgeModule
+    Public Overridable ReadOnly Property ComBridgeModule() As CModule Implements IDevice.ComBridgeModule
         Get
             Return _ComBridgeModule
         End Get
@@ -288,7 +288,7 @@ Public Class CDevice
     ''' where each array element represents a single Module instance within this Device.</returns>
     ''' <remarks>GET: each time this property is read, a network query will be performed.
     ''' Always returns a cached value after an initial network query.</remarks>
-    Public ReadOnly Property Modules() As CModule() Implements IDevice.Modules
+    Public Overridable ReadOnly Property Modules() As CModule() Implements IDevice.Modules
         Get
             ' This returns the cached array itself with no query, so callers share the same
             ' array.
@@ -307,7 +307,7 @@ Public Class CDevice
     ''' <remarks>GET: each time this property is read, a network query will be performed.
     ''' Always returns a cached value after an initial network query.
     ''' Scripting-friendly method</remarks>
-    <ComVisible(True)> Public Function iopGetModules() As CModule() Implements IDevice.iopGetModules
+    <ComVisible(True)> Public Overridable Function iopGetModules() As CModule() Implements IDevice.iopGetModules
         Return Modules
     End Function
 #End Region '-------------------------------------------------------------------- properties
@@ -318,7 +318,7 @@ Public Class CDevice
     ''' Find or re-find the modules on this device
     ''' </summary>
     ''' <remarks>Refreshes cached module list</remarks>
-    <ComVisible(True)> Public Sub FindModules() Implements IDevice.FindModules
+    <ComVisible(True)> Public Overridable Sub FindModules() Implements IDevice.FindModules
         ' Discovery for this device is delegated to the parent Communicator.
         _ParentCommunicator.FindModules(Me)
     End Sub
@@ -383,7 +383,7 @@ Public Class CDevice
     ''' <remarks>GET: each time this property is read, a network query will be performed.
     ''' Always returns a cached value after an initial network query.
     ''' Scripting-friendly method</remarks>
-    <ComVisible(True)> Public Function SelectModules(ByVal ModuleClass As CModule.EModuleClass, Optional ByVal ModuleType As EModuleType = EModuleType.UNKNOWN) As CModule() Implements IDevice.SelectModules
+    <ComVisible(True)> Public Overridable Function SelectModules(ByVal ModuleClass As CModule.EModuleClass, Optional ByVal ModuleType As EModuleType = EModuleType.UNKNOWN) As CModule() Implements IDevice.SelectModules
         Dim tempList As New ArrayList
 
         If (_ComBridgeModule IsNot Nothing) Then
@@ -421,7 +421,7 @@ Public Class CDevice
     ''' <remarks>GET: each time this property is read, a network query will be performed.
     ''' Always returns a cached value after an initial network query.
     ''' Scripting-friendly method</remarks>
-    <ComVisible(True)> Public Function SelectModules(ByVal SearchString As String) As CModule() Implements IDevice.SelectModules
+    <ComVisible(True)> Public Overridable Function SelectModules(ByVal SearchString As String) As CModule() Implements IDevice.SelectModules
         Dim tempList As New ArrayList
 
         ' Contains is an ordinal, case-sensitive match. An empty SearchString matches every
@@ -460,7 +460,7 @@ Public Class CDevice
     ''' GET: each time this property is read, a network query will be performed.
     ''' Always returns a cached value after an initial network query.
     ''' </remarks>
-    <ComVisible(True)> Public Function SModule(ByVal Name As String) As CModule Implements IDevice.SModule
+    <ComVisible(True)> Public Overridable Function SModule(ByVal Name As String) As CModule Implements IDevice.SModule
         For Each mod1 As CModule In _Modules
             ' The match is exact and case-sensitive, and the first module in array order wins.
             If (mod1._Name = Name) Then
@@ -505,7 +505,7 @@ Public Class CDevice
 
 #Region "LFE File Implementation"
 
-    <ComVisible(False)> Friend Sub LoadLFEString(ByVal LFEInfoString As String)
+    <ComVisible(False)> Friend Overridable Sub LoadLFEString(ByVal LFEInfoString As String)
         Try
             ' Load the schema information
             Dim lfeStream As MemoryStream = New MemoryStream((Encoding.UTF8.GetBytes(My.Resources.LFEXsd)))
@@ -531,7 +531,7 @@ Public Class CDevice
         End Try
     End Sub
 
-    <ComVisible(False)> Friend Sub LoadLFEFile(ByVal Filename As String)
+    <ComVisible(False)> Friend Overridable Sub LoadLFEFile(ByVal Filename As String)
         Try
             ' Load the schema information
             Dim lfeStream As MemoryStream = New MemoryStream((Encoding.UTF8.GetBytes(My.Resources.LFEXsd)))
@@ -559,7 +559,7 @@ Public Class CDevice
     ''' <remarks>Return type:  String
     ''' Returns a string of an XML object containing LFE file information.
     ''' </remarks>
-    <ComVisible(True)> Public Function DumpLFEString() As <MarshalAs(UnmanagedType.AnsiBStr)> String Implements IDevice.DumpLFEString
+    <ComVisible(True)> Public Overridable Function DumpLFEString() As <MarshalAs(UnmanagedType.AnsiBStr)> String Implements IDevice.DumpLFEString
         Dim cfg As New XmlDocument
         DumpLFEWorker(cfg)
         Return cfg.OuterXml
@@ -571,7 +571,7 @@ Public Class CDevice
     ''' <param name="Filename"></param>
     ''' <remarks>Produces a file containing LFE data for this device.
     ''' </remarks>
-    <ComVisible(True)> Public Sub DumpLFEFile(ByVal Filename As String) Implements IDevice.DumpLFEFile
+    <ComVisible(True)> Public Overridable Sub DumpLFEFile(ByVal Filename As String) Implements IDevice.DumpLFEFile
         Dim cfg As New XmlDocument
         DumpLFEWorker(cfg)
         ' Save only runs after DumpLFEWorker has validated the document, so a failed dump

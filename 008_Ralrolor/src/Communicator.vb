@@ -393,7 +393,7 @@ Public Class Communicator
     ''' TransactIteration calls this before writing, so a closed port fails there with nothing sent.
     ''' </summary>
     <System.Runtime.InteropServices.ComVisible(False)> _
-    Private Sub PortFlush()
+    Friend Sub PortFlush()
         Using tempLock As Ralrolor.Threading.LockToken = commuLock.Lock
             'check to see that we even have an open port
             If oSerial.IsOpen = False Then
@@ -424,7 +424,7 @@ Public Class Communicator
     ''' pNumBytes to 0 before throwing.
     ''' </summary>
     <System.Runtime.InteropServices.ComVisible(False)> _
-    Private Sub PortRead(ByRef pRxBuffer() As Byte, _
+    Friend Sub PortRead(ByRef pRxBuffer() As Byte, _
                          ByRef pNumBytes As Integer, _
                          ByVal dwTimeout As Integer)
         Using tempLock As Ralrolor.Threading.LockToken = commuLock.Lock
@@ -562,7 +562,7 @@ Public Class Communicator
     ''' changed.
     ''' </summary>
     <System.Runtime.InteropServices.ComVisible(False)> _
-    Private Sub PortWrite(ByRef pTxBuffer() As Byte, _
+    Friend Sub PortWrite(ByRef pTxBuffer() As Byte, _
                           ByVal dwNumBytes As Integer, _
                           ByVal dwTimeout As Integer)
         Using tempLock As Ralrolor.Threading.LockToken = commuLock.Lock

@@ -116,8 +116,7 @@ Friend Class CMD_GET_ADC
 
 #Region " CLASS COMMAND PROPERTIES "
 
-    Public Property Cmd_DestAddress() As String Implements ICMD_GET_ADC.Cmd_DestAddress
-        <MarshalAs(UnmanagedType.AnsiBStr)> _
+    Public Property Cmd_DestAddress() As <MarshalAs(UnmanagedType.AnsiBStr)> String Implements ICMD_GET_ADC.Cmd_DestAddress
         Get
             Return _Cmd_DestAddress.FullAddress
         End Get

@@ -102,8 +102,7 @@ Public Class CMD_GET_MEAS
         End Set
     End Property
 
-    Public Property Cmd_DestAddress() As String Implements ICMD_GET_MEAS.Cmd_DestAddress
-        <MarshalAs(UnmanagedType.AnsiBStr)> _
+    Public Property Cmd_DestAddress() As <MarshalAs(UnmanagedType.AnsiBStr)> String Implements ICMD_GET_MEAS.Cmd_DestAddress
         Get
             Return _Cmd_DestAddress.FullAddress
         End Get

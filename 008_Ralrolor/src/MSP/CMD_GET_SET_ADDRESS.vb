@@ -92,8 +92,7 @@ Friend Class CMD_GET_SET_ADDRESS
 
 #Region " CLASS COMMAND PROPERTIES "
 
-    Public Property Cmd_DestAddress() As String Implements ICMD_GET_SET_ADDRESS.Cmd_DestAddress
-        <MarshalAs(UnmanagedType.AnsiBStr)> _
+    Public Property Cmd_DestAddress() As <MarshalAs(UnmanagedType.AnsiBStr)> String Implements ICMD_GET_SET_ADDRESS.Cmd_DestAddress
         Get
             Return _Cmd_DestAddress.FullAddress
         End Get
@@ -111,8 +110,7 @@ Friend Class CMD_GET_SET_ADDRESS
         End Set
     End Property
 
-    Public Property Cmd_NewAddress() As String Implements ICMD_GET_SET_ADDRESS.Cmd_NewAddress
-        <MarshalAs(UnmanagedType.AnsiBStr)> _
+    Public Property Cmd_NewAddress() As <MarshalAs(UnmanagedType.AnsiBStr)> String Implements ICMD_GET_SET_ADDRESS.Cmd_NewAddress
         Get
             Return _Cmd_NewAddress.FullAddress
         End Get
@@ -140,8 +138,7 @@ Friend Class CMD_GET_SET_ADDRESS
         End Get
     End Property
 
-    Public ReadOnly Property Rsp_Address() As String Implements ICMD_GET_SET_ADDRESS.Rsp_Address
-        <MarshalAs(UnmanagedType.AnsiBStr)> _
+    Public ReadOnly Property Rsp_Address() As <MarshalAs(UnmanagedType.AnsiBStr)> String Implements ICMD_GET_SET_ADDRESS.Rsp_Address
         Get
             Return _Rsp_Address.FullAddress
         End Get

@@ -6,7 +6,6 @@ Namespace VFI
 Partial Friend Class SoftFlow
 	
 	'Constants
-	Public Const HELP_TCARD_OTHER_CALLER As Integer = 17
 	' TSK Correlation Predefined Gases List
 	' --------------------------------------------------
 	' --------------------------------------------------

@@ -4,7 +4,6 @@ Imports VB = Microsoft.VisualBasic
 Namespace VFI
 Partial Friend Class SoftFlow
 
-    Public Const HELP_TCARD_OTHER_CALLER As Integer = 17
 
 
     '*************************************************************************************************

@@ -1,8 +1,6 @@
 Namespace VFI
 Partial Friend Class SoftFlow
 
-    Public Const LbperFtToKgperM As Single = 16.01846F
-    Public Const conPSI_2_INWC4C As Single = 27.6807F
 
     Public Function ConvertMassUnits() As Single
 

@@ -85,14 +85,6 @@ Partial Friend Class SoftFlow
         Public MassFlowTime As Integer
     End Structure
 
-    '------------------------------------------------
-    'The structure UserPlot defines a UserPlot range
-    '------------------------------------------------
-    Public Structure UserPlot
-        Public Selected As Integer
-        Public Range As Single
-    End Structure
-
     Public Structure ModBusDevice
         ''' <summary>
         ''' Dim inside a Structure declares a Public field, so these fields are as visible as those
@@ -197,7 +189,6 @@ Partial Friend Class SoftFlow
     '---------------------------------
     ' Keyboard and Menu Command Codes
     '---------------------------------
-    Public Const HELP_TCARD_OTHER_CALLER As Integer = 17
 
     '----------------------------
     ' Analog output command codes

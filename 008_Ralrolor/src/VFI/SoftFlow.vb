@@ -911,6 +911,11 @@ Partial Friend Class SoftFlow
         End Get
     End Property
 
+    ''' <summary>Fluid codes for Fluid, as ConvertFluidTypeToText numbers them.</summary>
+    Public Enum EFluid
+        FLUID_AIR = 0
+    End Enum
+
     Public Property Fluid() As Integer
         Set(ByVal Value As Integer)
             Fluidinfo.Type = Value

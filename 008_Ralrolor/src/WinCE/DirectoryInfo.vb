@@ -6,7 +6,7 @@ Namespace WinCE
     Public NotInheritable Class DirectoryInfo
         Inherits FileSystemInfo
 
-        Public Sub New(ByVal owner As WinCE.WinCEDevice, ByVal path As String)
+        Public Sub New(ByVal owner As WinCEDevice, ByVal path As String)
             If path Is Nothing Then Throw New ArgumentNullException
             path = path.Trim
             If path = String.Empty Then Throw New ArgumentException
@@ -63,7 +63,7 @@ Namespace WinCE
             End If
         End Sub
 
-        Private _device As WinCE.WinCEDevice
+        Private _device As WinCEDevice
 
         ''' <summary>
         ''' Directories come first in the result, then files. Each entry makes its own device query

@@ -5,6 +5,11 @@ Namespace WinCE.MSP
     Friend Class CopyFileCommand
         Inherits FileSystemCommand
 
+        ''' <summary>The overwrite flag goes as the data byte, "1" or "0".</summary>
+        Public Sub New(ByVal source As String, ByVal destination As String, ByVal overwrite As Boolean)
+            MyBase.New(FSCommandType.File, source, destination, If(overwrite, "1"c, "0"c))
+        End Sub
+
         ''' <summary>
         ''' Both paths must be non-empty and start with a backslash. Surrounding whitespace is not
         ''' trimmed, so a leading space fails the check.

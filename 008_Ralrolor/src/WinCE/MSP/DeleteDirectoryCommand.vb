@@ -7,6 +7,11 @@ Namespace WinCE.MSP
     Friend Class DeleteDirectoryCommand
         Inherits FileSystemCommand
 
+        ''' <summary>The recursive flag goes as the data byte, "1" or "0".</summary>
+        Public Sub New(ByVal path As String, ByVal recursive As Boolean)
+            MyBase.New(FSCommandType.Directory, path, Nothing, If(recursive, "1"c, "0"c))
+        End Sub
+
         ''' <summary>
         ''' The path must be non-empty and start with a backslash.
         ''' </summary>

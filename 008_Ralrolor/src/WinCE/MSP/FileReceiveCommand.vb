@@ -64,17 +64,17 @@ Friend Class FileReceiveCommand
         End If
         ' An existing destination is deleted here only when overwrite is True. Otherwise the
         ' constructor throws and no request is built.
-        If File.Exists(destPath) Then
+        If System.IO.File.Exists(destPath) Then
             If Not overwrite Then
                 Throw New IOException("Destination file already exists")
             Else
-                File.Delete(destPath)
+                System.IO.File.Delete(destPath)
             End If
         End If
         ' Missing parent folders are created now, so File.Create in OnResponseReceived finds the
         ' folder.
-        If Not Directory.Exists(Path.GetDirectoryName(destPath)) Then
-            Directory.CreateDirectory(Path.GetDirectoryName(destPath))
+        If Not System.IO.Directory.Exists(Path.GetDirectoryName(destPath)) Then
+            System.IO.Directory.CreateDirectory(Path.GetDirectoryName(destPath))
         End If
 
         ' The payload is "F", a tab (9), the ASCII source path and a zero byte. For example,
@@ -127,7 +127,7 @@ Friend Class FileReceiveCommand
             Case MSP.Datapack.FragmentPosition.First, MSP.Datapack.FragmentPosition.NotFragmented
                 ' A first or unfragmented reply creates or truncates the file. A Mid fragment
                 ' writes to the stream opened earlier, so fragments must arrive in order.
-                m_writer = File.Create(DestinationPath)
+                m_writer = System.IO.File.Create(DestinationPath)
             Case MSP.Datapack.FragmentPosition.Mid
         End Select
 

@@ -82,7 +82,7 @@ Friend NotInheritable Class GetFileCommand
             Case MSP.Datapack.FragmentPosition.First, MSP.Datapack.FragmentPosition.NotFragmented
                 ' File.Create truncates any existing destination. This command never checks for an
                 ' existing file.
-                m_writer = File.Create(DestinationPath)
+                m_writer = System.IO.File.Create(DestinationPath)
             Case MSP.Datapack.FragmentPosition.Mid
         End Select
 

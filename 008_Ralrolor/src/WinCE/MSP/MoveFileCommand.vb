@@ -6,6 +6,11 @@ Namespace WinCE.MSP
 Friend NotInheritable Class MoveFileCommand
     Inherits FileSystemCommand
 
+    ''' <summary>The overwrite flag goes as the data byte, "1" or "0".</summary>
+    Public Sub New(ByVal source As String, ByVal destination As String, ByVal overwrite As Boolean)
+        MyBase.New(FSCommandType.File, source, destination, If(overwrite, "1"c, "0"c))
+    End Sub
+
     Protected Friend Overrides Sub OnResponseError(ByVal errorCode As Integer)
         Select Case errorCode
             Case 3  ' ERROR_PATH_NOT_FOUND = 3

@@ -94,6 +94,17 @@ End Interface
 
 #End Region
 
+#Region " Response "
+
+''' <summary>
+''' Marker of what SendData hands back: a typed response, or TimeoutResponse, BadCRCResponse or
+''' ErrorResponse.
+''' </summary>
+Friend Interface IResponse
+End Interface
+
+#End Region
+
 #End Region
 
 End Namespace

@@ -1,0 +1,68 @@
+'------------------------------------------------------------------------------
+' Strongly typed access to Resources.resx, in the form the VB resource designer gives
+' My.Resources. Kept by hand: add a property here for each string added to Resources.resx.
+'------------------------------------------------------------------------------
+
+Option Strict On
+Option Explicit On
+
+Namespace My.Resources
+
+    '''<summary>
+    '''  A strongly-typed resource class, for looking up localized strings, etc.
+    '''</summary>
+    <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
+     Global.Microsoft.VisualBasic.HideModuleNameAttribute()> _
+    Friend Module Resources
+
+        Private resourceMan As Global.System.Resources.ResourceManager
+
+        Private resourceCulture As Global.System.Globalization.CultureInfo
+
+        '''<summary>
+        '''  Returns the cached ResourceManager instance used by this class.
+        '''</summary>
+        <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)> _
+        Friend ReadOnly Property ResourceManager() As Global.System.Resources.ResourceManager
+            Get
+                If Object.ReferenceEquals(resourceMan, Nothing) Then
+                    Dim temp As Global.System.Resources.ResourceManager = New Global.System.Resources.ResourceManager("Ralrolor.Resources", GetType(Resources).Assembly)
+                    resourceMan = temp
+                End If
+                Return resourceMan
+            End Get
+        End Property
+
+        '''<summary>
+        '''  Overrides the current thread's CurrentUICulture property for all
+        '''  resource lookups using this strongly typed resource class.
+        '''</summary>
+        <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)> _
+        Friend Property Culture() As Global.System.Globalization.CultureInfo
+            Get
+                Return resourceCulture
+            End Get
+            Set(ByVal value As Global.System.Globalization.CultureInfo)
+                resourceCulture = value
+            End Set
+        End Property
+
+        '''<summary>
+        '''  The LFE file schema (LFE.xsd).
+        '''</summary>
+        Friend ReadOnly Property LFEXsd() As String
+            Get
+                Return ResourceManager.GetString("LFEXsd", resourceCulture)
+            End Get
+        End Property
+
+        '''<summary>
+        '''  The VFIConfig file schema (VFIConfig.xsd).
+        '''</summary>
+        Friend ReadOnly Property VFIConfigXsd() As String
+            Get
+                Return ResourceManager.GetString("VFIConfigXsd", resourceCulture)
+            End Get
+        End Property
+    End Module
+End Namespace
