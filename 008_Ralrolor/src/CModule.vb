@@ -591,12 +591,12 @@ Public Class CModule
             _ParentCommunicator.Transact(cmd, 5)
 
             If cmd.Rsp_StatusGeneral = MSP.CMessage.EStatusGeneral.GOOD Then
-                If cmd.Info_ModuleBasicSummary.Rsp_StatusIndividual = MSP.CMessage.EStatusIndividual.GOOD Then
+                If cmd.Info_MainSummary.Rsp_StatusIndividual = MSP.CMessage.EStatusIndividual.GOOD Then
                     _ModuleSN = cmd.Info_MainSummary.Rsp_ModuleSN
                     _ModuleClass = cmd.Info_MainSummary.Rsp_ModuleClass
                     _ModuleType = cmd.Info_MainSummary.Rsp_ModuleType
                 Else
-                    Throw New Exception("MSP Error, bad StatusIndividual: " & cmd.Info_ModuleBasicSummary.Rsp_StatusIndividual.ToString & ".")
+                    Throw New Exception("MSP Error, bad StatusIndividual: " & cmd.Info_MainSummary.Rsp_StatusIndividual.ToString & ".")
                 End If
             Else
                 Throw New Exception("MSP Error, bad StatusGeneral: " & cmd.Rsp_StatusGeneral.ToString & ".")
@@ -937,7 +937,7 @@ Public Class CModule
 
                     End Select
                 Else
-                    Throw New Exception("MSP Error, bad StatusIndividual: " & cmd.Info_ModuleBasicSummary.Rsp_StatusIndividual.ToString & ".")
+                    Throw New Exception("MSP Error, bad StatusIndividual: " & cmd.Info_MainSummary.Rsp_StatusIndividual.ToString & ".")
                 End If
             Else
                 Throw New Exception("MSP Error, bad StatusGeneral: " & cmd.Rsp_StatusGeneral.ToString & ".")
@@ -1203,7 +1203,7 @@ Public Class CModule
                             Return cmd.Info_SensorSummary.Rsp_MaxRRoD
                     End Select
                 Else
-                    Throw New Exception("MSP Error, bad StatusIndividual: " & cmd.Info_ModuleBasicSummary.Rsp_StatusIndividual.ToString & ".")
+                    Throw New Exception("MSP Error, bad StatusIndividual: " & cmd.Info_SensorSummary.Rsp_StatusIndividual.ToString & ".")
                 End If
             Else
                 Throw New Exception("MSP Error, bad StatusGeneral: " & cmd.Rsp_StatusGeneral.ToString & ".")
@@ -1792,8 +1792,8 @@ Public Class CModule
                             SessionMinimum = chan.Rsp_Minimum
                             Measurement = chan.Rsp_Measurement
                         Case EXGetMeasOp.Percents
-                            PercentOfRange = chan.Rsp_PercentLimits
-                            PercentOfLimits = chan.Rsp_PercentRange
+                            PercentOfLimits = chan.Rsp_PercentLimits
+                            PercentOfRange = chan.Rsp_PercentRange
                         Case EXGetMeasOp.Reset
                     End Select
                 Else

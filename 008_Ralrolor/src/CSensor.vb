@@ -841,6 +841,7 @@ Public Class CSensor
                 msgSensorInfo.Cmd_DestAddress = _ParentModule.Address
                 msgSensorInfo.Cmd_InfoType = CMD_GET_SET_INFO.EInfoType.SENSOR_SUMMARY
                 msgSensorInfo.Cmd_Operation = CMD_GET_SET_INFO.EGetSetInfoOperation.GET_INFO
+                msgSensorInfo.Info_SensorSummary.Cmd_CMSChan = _CMSChannel
                 ' Transact fills the response fields of msgSensorInfo, and the status checks
                 ' below read them.
                 _ParentCommunicator.Transact(msgSensorInfo, 5)

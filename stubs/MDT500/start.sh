@@ -2,16 +2,14 @@
 # Stand-in (stubs/): starts the MDT500 stand-in (this folder) behind the serial cable stand-in
 # (stubs/serial/cable.sh), prints the serial port name to open, and runs until interrupted.
 # Usage: start.sh [HOST_LINK]
-#   HOST_LINK: the port to open; default /dev/ttyUSB-MDT500 (listed by SerialPort.GetPortNames)
-#   when /dev is writable, else $TMPDIR/ttyUSB-MDT500.
+#   HOST_LINK: the port to open, default /dev/ttyUSB-MDT500 (SerialPort.GetPortNames lists it);
+#   where its folder is not writable, the same name in $TMPDIR.
 #   MDT500_CONTROL=PATH: a FIFO made there takes fault lines for the stand-in (see Program.cs).
 # The program that opens the port runs with LD_PRELOAD=<repo>/stubs/serial/libptyshim.so.
 set -euo pipefail
 here="$(cd "$(dirname "$0")" && pwd)"
-host="${1:-}"
-if [ -z "$host" ]; then
-  if [ -w /dev ]; then host=/dev/ttyUSB-MDT500; else host="${TMPDIR:-/tmp}/ttyUSB-MDT500"; fi
-fi
+host="${1:-/dev/ttyUSB-MDT500}"
+[ -w "$(dirname "$host")" ] || host="${TMPDIR:-/tmp}/$(basename "$host")"
 exe="$here/bin/Release/net48/MDT500.exe"
 if [ ! -f "$exe" ] || [ -n "$(find "$here" -maxdepth 1 -name '*.cs' -newer "$exe")" ]; then
   dotnet build "$here/MDT500.csproj" -c Release -nologo -v q >&2

@@ -304,6 +304,7 @@ Namespace MSP
         Command.SrceAddress = 240
         Command.DestAddress = _Cmd_DestAddress.NetworkAddress
         Command._Command1 = 7
+        Command.Command2 = _Cmd_Operation
         Command.Command3 = 0
         Command.SuppressResponse = CMessage.ESuppressResponse.DO_NOT_SUPPRESS_RESPONSE
         Command.Counter = 0
