@@ -256,9 +256,11 @@ namespace Mdt500StandIn
             }
             if (broadcast && c.Cmd1 == 0x21 && c.Cmd2 == 192)
             {
-                // Broadcast SET_USE_TEMP: one module not yet on a temporary address takes it and answers;
-                // the com bridge keeps its own. With none left the line stays quiet.
-                targets = targets.Where(m => !m.ComBridge && !m.UseTemp).Take(1).ToList();
+                // Broadcast SET_USE_TEMP: one module not yet on a temporary address takes it and answers
+                // (the one already on that slot answers a repeat); the com bridge keeps its own address.
+                // With none left the line stays quiet.
+                byte slot = c.Data.Length > 2 ? c.Data[2] : (byte)0;
+                targets = targets.Where(m => !m.ComBridge && (!m.UseTemp || m.Temp == slot)).Take(1).ToList();
             }
             if (targets.Count == 0) return null;
 
