@@ -260,6 +260,15 @@ Public Class Communicator
     End Function
 
     ''' <summary>
+    ''' True while a port opened by PortOpen is open.
+    ''' </summary>
+    Public ReadOnly Property IsOpen() As Boolean
+        Get
+            Return oSerial.IsOpen
+        End Get
+    End Property
+
+    ''' <summary>
     ''' Accepts 1 to 255 and builds the name from the number, so 3 becomes "COM3". The lock is held
     ''' while delegating, so both steps run as one operation.
     ''' </summary>
@@ -1368,6 +1377,15 @@ Public Class Communicator
                 End If
             End If
 
+            ' A WinCE handheld answers as a user-interface module: it is the whole device.
+            If countOuter > 0 AndAlso cmd.Info_MainSummary.Rsp_ModuleClass = CModule.EModuleClass.CONTROL_USER_INTERFACE Then
+                _Devices = New CDevice() {New WinCEDevice(Me)}
+                _WorkerThreadAbortFlag = False
+                _WorkerThreadStatus = EWorkerThreadStatus.COMPLETED_SUCCESSFULLY
+                _WorkerThreadLastMessage = "Complete"
+                Exit Sub
+            End If
+
             'save off the first device we've seen if the one we found is in the specified address range
             If countOuter > 0 And (firstSeen Or stopAtFirstDevice) Then
                 'convert it to a com device and move it over to the devices array
@@ -2370,6 +2388,13 @@ Public Class Communicator
         Array.Sort(out2)
 
         Return out2
+    End Function
+
+    ''' <summary>
+    ''' The devices that SelectDevices(SearchString) finds and that are of type T, such as WinCEDevice.
+    ''' </summary>
+    Public Function SelectDevices(Of T As CDevice)(ByVal SearchString As String) As T()
+        Return SelectDevices(SearchString).OfType(Of T)().ToArray()
     End Function
 
     ''' <summary>

@@ -189,7 +189,7 @@ Namespace WinCE
 
 			If doRemoteValidation Then
 				'Check if directory exists on device
-				If Exists(IO.Path.GetDirectoryName(path)) = False Then
+				If Exists(DevicePath.GetDirectoryName(path)) = False Then
 					Throw New IO.DirectoryNotFoundException
 				End If
 			End If
@@ -211,7 +211,7 @@ Namespace WinCE
 			End If
 			' Names come back relative and are joined to path: "\Temp" and "a.txt" give
 			' "\Temp\a.txt".
-			filesList = resp.Items.Select(Function(item) IO.Path.Combine(path, item)).ToList
+			filesList = resp.Items.Select(Function(item) DevicePath.Combine(path, item)).ToList
 
 			' Subfolders are listed with "*" whatever searchPattern is. Matching files are
 			' therefore collected from every subfolder, not only from subfolders that match the
@@ -271,7 +271,7 @@ Namespace WinCE
 
 			If doRemoteValidation Then
 				'Check if directory exists on device
-				If Exists(IO.Path.GetDirectoryName(path)) = False Then
+				If Exists(DevicePath.GetDirectoryName(path)) = False Then
 					Throw New IO.DirectoryNotFoundException
 				End If
 			End If
@@ -289,7 +289,7 @@ Namespace WinCE
 			If resp Is Nothing Then
 				Return Nothing
 			End If
-			folderList = resp.Items.Select(Function(item) IO.Path.Combine(path, item)).ToList
+			folderList = resp.Items.Select(Function(item) DevicePath.Combine(path, item)).ToList
 
 			' Unlike GetFiles, recursion here uses searchPattern. Only folders matching it are
 			' descended into, and their matching children are appended after all top-level
@@ -504,12 +504,12 @@ Namespace WinCE
 						End If
 					End If
 
-					Dim targetFileName As String = IO.Path.Combine(FoldersItem.Target, IO.Path.GetFileName(sourceFileName))
+					Dim targetFileName As String = DevicePath.Combine(FoldersItem.Target, DevicePath.GetFileName(sourceFileName))
 					'The File.Copy() Will take care of Source File Not Found
 					m_parent.File.Copy(sourceFileName, targetFileName, overwrite)
 				Next
 				For Each sourceDirName As String In GetDirectories(FoldersItem.Source)
-					foldStack.Push(New Folders(sourceDirName, IO.Path.Combine(FoldersItem.Target, IO.Path.GetFileName(sourceDirName))))
+					foldStack.Push(New Folders(sourceDirName, DevicePath.Combine(FoldersItem.Target, DevicePath.GetFileName(sourceDirName))))
 				Next
 
 			End While
@@ -586,11 +586,11 @@ Namespace WinCE
 				CreateDirectory(FoldersItem.Target)
 
 				For Each sourceFileName As String In GetFiles(FoldersItem.Source)
-					Dim targetFileName As String = IO.Path.Combine(FoldersItem.Target, IO.Path.GetFileName(sourceFileName))
+					Dim targetFileName As String = DevicePath.Combine(FoldersItem.Target, DevicePath.GetFileName(sourceFileName))
 					m_parent.File.Move(sourceFileName, targetFileName, overwrite, doRemoteValidation)
 				Next
 				For Each sourceDirName As String In GetDirectories(FoldersItem.Source)
-					foldStack.Push(New Folders(sourceDirName, IO.Path.Combine(FoldersItem.Target, IO.Path.GetFileName(sourceDirName))))
+					foldStack.Push(New Folders(sourceDirName, DevicePath.Combine(FoldersItem.Target, DevicePath.GetFileName(sourceDirName))))
 				Next
 
 			End While

@@ -29,7 +29,7 @@ Namespace WinCE
             End If
 
             ' The parent folder must exist on the device before the attributes query is sent.
-            If owner.Directory.Exists(System.IO.Path.GetDirectoryName(path)) = False Then Throw New ArgumentException("Directory does not exist")
+            If owner.Directory.Exists(DevicePath.GetDirectoryName(path)) = False Then Throw New ArgumentException("Directory does not exist")
 
             Dim params As New MSP.FileAttributesCommand(path)
             Dim response = owner.Agent.SendData(params)
@@ -56,7 +56,7 @@ Namespace WinCE
                 _fullName = path
                 _lastAccessTime = t.LastAccessTime
                 _lastWriteTime = t.LastWriteTime
-                _name = System.IO.Path.GetFileName(path)
+                _name = DevicePath.GetFileName(path)
                 ' Only an existing directory gets a device reference, and GetFileSystemInfos
                 ' relies on it.
                 _device = owner

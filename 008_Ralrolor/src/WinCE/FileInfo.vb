@@ -88,7 +88,7 @@ Namespace WinCE
 				_fullName = fileName
 				_lastAccessTime = resp.LastAccessTime
 				_lastWriteTime = resp.LastWriteTime
-				_name = System.IO.Path.GetFileName(fileName)
+				_name = DevicePath.GetFileName(fileName)
 				_size = resp.Size
 
 				_device = owner

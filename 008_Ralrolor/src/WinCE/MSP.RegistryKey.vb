@@ -109,7 +109,7 @@ Friend NotInheritable Class RegistryKey
             ' Path.Combine joins with a backslash, e.g. "Software" and "App" give "Software\App".
             ' A subkey starting with "\" is rooted, so Path.Combine returns it alone instead of
             ' appending it.
-            fullPath = Path.Combine(m_subkey, subkey)
+            fullPath = DevicePath.Combine(m_subkey, subkey)
         End If
 
         Dim cmd As New CreateRegistryKeyCommand(m_hive, fullPath)
@@ -156,7 +156,7 @@ Friend NotInheritable Class RegistryKey
             Return New RegistryKey(m_parent, m_hive, name)
         End If
 
-        Return New RegistryKey(m_parent, m_hive, Path.Combine(m_subkey, name))
+        Return New RegistryKey(m_parent, m_hive, DevicePath.Combine(m_subkey, name))
 
     End Function
 
@@ -189,7 +189,7 @@ Friend NotInheritable Class RegistryKey
         If m_subkey Is Nothing Then
             fullPath = subkey
         Else
-            fullPath = Path.Combine(m_subkey, subkey)
+            fullPath = DevicePath.Combine(m_subkey, subkey)
         End If
 
         Dim cmd As New DeleteRegistryKeyCommand(m_hive, fullPath)
@@ -341,14 +341,14 @@ Friend NotInheritable Class RegistryKey
 
         ' For "Sub\Val", GetFileName gives "Val" and GetDirectoryName gives "Sub". A name without
         ' a backslash is left unchanged, so the plain branch below is taken.
-        Dim fName = Path.GetFileName(name)
+        Dim fName = DevicePath.GetFileName(name)
         Dim wkSub As String = If(m_subkey Is Nothing, String.Empty, m_subkey)
         'Deal with the case in which name is a subfolder
         If name <> fName Then
-            ' With no subkey, wkSub starts empty and Path.Combine("", "Sub") gives "Sub".
-            wkSub = Path.Combine(wkSub, Path.GetDirectoryName(name))
+            ' With no subkey, wkSub starts empty and DevicePath.Combine("", "Sub") gives "Sub".
+            wkSub = DevicePath.Combine(wkSub, DevicePath.GetDirectoryName(name))
             'create the path if it does not exist
-            CreateSubKey(Path.GetDirectoryName(name))
+            CreateSubKey(DevicePath.GetDirectoryName(name))
 
             ' The folder is created before the value is written, so the set command has an
             ' existing key to target.

@@ -79,11 +79,11 @@ Friend Class GetRegistryValueCommand
         ' A value name that contains a path is split. Its folder part joins the key and the last
         ' segment becomes the name. For example, key "Software" with name "App\Ver" becomes key
         ' "Software\App" with name "Ver".
-        Dim vn As String = Path.GetFileName(valueName)
+        Dim vn As String = DevicePath.GetFileName(valueName)
         If valueName <> vn Then
             ' A Nothing key becomes empty only so Path.Combine can join the parts.
             If key Is Nothing Then key = String.Empty
-            key = Path.Combine(key, Path.GetDirectoryName(valueName))
+            key = DevicePath.Combine(key, DevicePath.GetDirectoryName(valueName))
             valueName = vn
         End If
 

@@ -139,8 +139,8 @@ Friend NotInheritable Class SetRegistryValueCommand
 
         ' With key "Software\App" and name "Ver" under LocalMachine, this gives
         ' "HKLM\Software\App\Ver".
-        hive = Path.Combine(hive, m_key)
-        hive = Path.Combine(hive, m_valueName)
+        hive = DevicePath.Combine(hive, m_key)
+        hive = DevicePath.Combine(hive, m_valueName)
 
         Payload = Encoding.ASCII.GetBytes(hive + vbNullChar)
 
