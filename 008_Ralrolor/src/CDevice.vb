@@ -125,6 +125,7 @@ Public Class CDevice
         _Name = ""
         _StackSN = ""
         _ProductName = ""
+        _ProductID = ""
         _ComBridgeModule = Nothing
         _Modules = Nothing
     End Sub

@@ -317,7 +317,7 @@ Public Class Communicator
                     .PortName = sPortName
                     .BaudRate = dwBaudRate
                     .DataBits = 8
-                    .DiscardNull = False
+                    ' DiscardNull stays at its default, False: Mono's SerialPort throws on any set of it.
                     .DtrEnable = False
                     ' The encoding only affects SerialPort's text methods; all traffic in this
                     ' class goes through the byte-array Read and Write.

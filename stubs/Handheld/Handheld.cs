@@ -203,10 +203,11 @@ static class Handheld
         ReplyOk(req);
     }
 
-    // Discovery asks for the main summary; a bare request (no datapack) gets the device text.
+    // Discovery asks any network for the main summary; a request to the handheld's own WinCE
+    // address (0x28) gets its device text at frame offset 48.
     static void Info(byte[] req)
     {
-        if (req[1] == Extended && req[2] == 0 && req[req.Length - 6] == 0x80 && req[req.Length - 5] == 0xF0)
+        if (req[4] == 0x28)
         {
             var d = new byte[4 + 32 + 32];
             Encoding.ASCII.GetBytes("Field Communicator " + StackSN).CopyTo(d, 36);
