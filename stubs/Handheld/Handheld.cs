@@ -103,13 +103,13 @@ static class Handheld
         return crc;
     }
 
-    static void Reply(byte[] req, byte[] data)
+    static void Reply(byte[] req, byte[] data, byte status = 0)
     {
         bool ext = req[1] == Extended;
         var f = new byte[12 + data.Length + (ext ? 6 : 0)];
         f[0] = Response; f[1] = req[1]; f[2] = (byte)data.Length;
         f[3] = req[4]; f[4] = req[3];
-        f[5] = req[5]; f[6] = req[6]; f[7] = req[7];
+        f[5] = req[5]; f[6] = req[6]; f[7] = req[7]; f[8] = status;
         Buffer.BlockCopy(data, 0, f, 12, data.Length);
         if (ext)
         {
@@ -185,7 +185,7 @@ static class Handheld
             case 0x8A: RegistryDelete(req, payload); break;
             case 0x8B: Attributes(req, fields); break;
             case 0x8F: ReplyPack(req, NotFragmented, 0, BitConverter.GetBytes(lastError)); break;
-            default: Reply(req, new byte[] { 0 }); break;
+            default: Reply(req, new byte[0], 1); break;   // general status: command unsupported
         }
     }
 
