@@ -199,7 +199,7 @@ static class Handheld
     static void Reset(byte[] req)
     {
         putTarget = null; putFailed = false; pendingValuePath = null; lastError = 0;
-        Console.WriteLine("handheld: reset");
+        Console.Error.WriteLine("handheld: reset");
         ReplyOk(req);
     }
 
