@@ -76,50 +76,50 @@ namespace LFE_Sample
 			InitializeComponent();
 
 			// Calculator Diff Pressure Combo Box - options
-			comboBox_dp_units.Items.Add(FlowCalculator.EPressureUnits.PASCAL);
-			comboBox_dp_units.Items.Add(FlowCalculator.EPressureUnits.KILOPASCAL);
-			comboBox_dp_units.Items.Add(FlowCalculator.EPressureUnits.BAR);
+			comboBox_dp_units.Items.Add(FlowCalculator.EPressureUnits.POUNDS_PER_SQUARE_INCH);
+			comboBox_dp_units.Items.Add(FlowCalculator.EPressureUnits.INCHES_OF_WATER_AT_20_DEGREES_CELCIUS);
+			comboBox_dp_units.Items.Add(FlowCalculator.EPressureUnits.INCHES_OF_WATER_AT_4_DEGREES_CELSIUS);
+			comboBox_dp_units.Items.Add(FlowCalculator.EPressureUnits.INCHES_OF_WATER_AT_60_DEGREES_FAHRENHEIT);
+			comboBox_dp_units.Items.Add(FlowCalculator.EPressureUnits.MILLIMETERS_OF_WATER_AT_20_DEGREES_CELCIUS);
+			comboBox_dp_units.Items.Add(FlowCalculator.EPressureUnits.MILLIMETERS_OF_WATER_AT_4_DEGREES_CELSIUS);
+			comboBox_dp_units.Items.Add(FlowCalculator.EPressureUnits.MILLIMETERS_OF_WATER_AT_60_DEGREES_FAHRENHEIT);
+			comboBox_dp_units.Items.Add(FlowCalculator.EPressureUnits.CENTIMETERS_OF_WATER_AT_20_DEGREES_CELCIUS);
+			comboBox_dp_units.Items.Add(FlowCalculator.EPressureUnits.CENTIMETERS_OF_WATER_AT_4_DEGREES_CELSIUS);
+			comboBox_dp_units.Items.Add(FlowCalculator.EPressureUnits.CENTIMETERS_OF_WATER_AT_60_DEGREES_FAHRENHEIT);
+			comboBox_dp_units.Items.Add(FlowCalculator.EPressureUnits.INCHES_OF_MERCURY);
+			comboBox_dp_units.Items.Add(FlowCalculator.EPressureUnits.CENTIMETERS_OF_MERCURY);
+			comboBox_dp_units.Items.Add(FlowCalculator.EPressureUnits.MILLIMETERS_OF_MERCURY);
+			comboBox_dp_units.Items.Add(FlowCalculator.EPressureUnits.KILOPASCALS);
 			comboBox_dp_units.Items.Add(FlowCalculator.EPressureUnits.MILLIBAR);
-			comboBox_dp_units.Items.Add(FlowCalculator.EPressureUnits.INCH_OF_MERCURY);            // inHg @ 60 DegF
-			comboBox_dp_units.Items.Add(FlowCalculator.EPressureUnits.INCH_OF_WATER);              // inH2O @ 60 DegF
-			comboBox_dp_units.Items.Add(FlowCalculator.EPressureUnits.CENTIMETER_OF_WATER_4DEGC); // cmH2O @ 4 DegC
-			comboBox_dp_units.Items.Add(FlowCalculator.EPressureUnits.MILLIMETER_OF_MERCURY_0DEGC);
-			comboBox_dp_units.Items.Add(FlowCalculator.EPressureUnits.PSI);
-			comboBox_dp_units.Items.Add(FlowCalculator.EPressureUnits.MILLIMETER_OF_WATER_4DEGC); // mmH20 @ 4 DegC
-			comboBox_dp_units.Items.Add(FlowCalculator.EPressureUnits.TORR);
-			comboBox_dp_units.Items.Add(FlowCalculator.EPressureUnits.CENTIMETER_OF_MERCURY_0DEGC);
-			comboBox_dp_units.Items.Add(FlowCalculator.EPressureUnits.OUNCE_PER_SQUARE_INCH);
-			comboBox_dp_units.Items.Add(FlowCalculator.EPressureUnits.POUND_PER_SQUARE_FOOT);
-			comboBox_dp_units.Items.Add(FlowCalculator.EPressureUnits.GRAM_PER_SQUARE_CENTIMETER);
 			comboBox_dp_units.SelectedIndex = 2;
 
 			// Calculator Abs Pressure Combo Box - options
-			comboBox_abs_units.Items.Add(FlowCalculator.EPressureUnits.PASCAL);
-			comboBox_abs_units.Items.Add(FlowCalculator.EPressureUnits.KILOPASCAL);
-			comboBox_abs_units.Items.Add(FlowCalculator.EPressureUnits.BAR);
+			comboBox_abs_units.Items.Add(FlowCalculator.EPressureUnits.POUNDS_PER_SQUARE_INCH);
+			comboBox_abs_units.Items.Add(FlowCalculator.EPressureUnits.INCHES_OF_WATER_AT_20_DEGREES_CELCIUS);
+			comboBox_abs_units.Items.Add(FlowCalculator.EPressureUnits.INCHES_OF_WATER_AT_4_DEGREES_CELSIUS);
+			comboBox_abs_units.Items.Add(FlowCalculator.EPressureUnits.INCHES_OF_WATER_AT_60_DEGREES_FAHRENHEIT);
+			comboBox_abs_units.Items.Add(FlowCalculator.EPressureUnits.MILLIMETERS_OF_WATER_AT_20_DEGREES_CELCIUS);
+			comboBox_abs_units.Items.Add(FlowCalculator.EPressureUnits.MILLIMETERS_OF_WATER_AT_4_DEGREES_CELSIUS);
+			comboBox_abs_units.Items.Add(FlowCalculator.EPressureUnits.MILLIMETERS_OF_WATER_AT_60_DEGREES_FAHRENHEIT);
+			comboBox_abs_units.Items.Add(FlowCalculator.EPressureUnits.CENTIMETERS_OF_WATER_AT_20_DEGREES_CELCIUS);
+			comboBox_abs_units.Items.Add(FlowCalculator.EPressureUnits.CENTIMETERS_OF_WATER_AT_4_DEGREES_CELSIUS);
+			comboBox_abs_units.Items.Add(FlowCalculator.EPressureUnits.CENTIMETERS_OF_WATER_AT_60_DEGREES_FAHRENHEIT);
+			comboBox_abs_units.Items.Add(FlowCalculator.EPressureUnits.INCHES_OF_MERCURY);
+			comboBox_abs_units.Items.Add(FlowCalculator.EPressureUnits.CENTIMETERS_OF_MERCURY);
+			comboBox_abs_units.Items.Add(FlowCalculator.EPressureUnits.MILLIMETERS_OF_MERCURY);
+			comboBox_abs_units.Items.Add(FlowCalculator.EPressureUnits.KILOPASCALS);
 			comboBox_abs_units.Items.Add(FlowCalculator.EPressureUnits.MILLIBAR);
-			comboBox_abs_units.Items.Add(FlowCalculator.EPressureUnits.INCH_OF_MERCURY);            // inHg @ 60 DegF
-			comboBox_abs_units.Items.Add(FlowCalculator.EPressureUnits.INCH_OF_WATER);              // inH2O @ 60 DegF
-			comboBox_abs_units.Items.Add(FlowCalculator.EPressureUnits.CENTIMETER_OF_WATER_4DEGC); // cmH2O @ 4 DegC
-			comboBox_abs_units.Items.Add(FlowCalculator.EPressureUnits.MILLIMETER_OF_MERCURY_0DEGC);
-			comboBox_abs_units.Items.Add(FlowCalculator.EPressureUnits.PSI);
-			comboBox_abs_units.Items.Add(FlowCalculator.EPressureUnits.MILLIMETER_OF_WATER_4DEGC); // mmH20 @ 4 DegC
-			comboBox_abs_units.Items.Add(FlowCalculator.EPressureUnits.TORR);
-			comboBox_abs_units.Items.Add(FlowCalculator.EPressureUnits.CENTIMETER_OF_MERCURY_0DEGC);
-			comboBox_abs_units.Items.Add(FlowCalculator.EPressureUnits.OUNCE_PER_SQUARE_INCH);
-			comboBox_abs_units.Items.Add(FlowCalculator.EPressureUnits.POUND_PER_SQUARE_FOOT);
-			comboBox_abs_units.Items.Add(FlowCalculator.EPressureUnits.GRAM_PER_SQUARE_CENTIMETER);
 			comboBox_abs_units.SelectedIndex = 0;        
 
 			// Calculator Temp Combo Box - options
-			comboBox_temp_units.Items.Add(FlowCalculator.ETemperatureUnits.DEGREE_C);
-			comboBox_temp_units.Items.Add(FlowCalculator.ETemperatureUnits.DEGREE_F);
-			comboBox_temp_units.Items.Add(FlowCalculator.ETemperatureUnits.DEGREE_K);
-			comboBox_temp_units.Items.Add(FlowCalculator.ETemperatureUnits.DEGREE_R);
+			comboBox_temp_units.Items.Add(FlowCalculator.ETemperatureUnits.DEGREES_FAHRENHEIT);
+			comboBox_temp_units.Items.Add(FlowCalculator.ETemperatureUnits.DEGREES_CELSIUS);
+			comboBox_temp_units.Items.Add(FlowCalculator.ETemperatureUnits.KELVIN);
+			comboBox_temp_units.Items.Add(FlowCalculator.ETemperatureUnits.DEGREES_RANKINE);
 			comboBox_temp_units.SelectedIndex = 0;
 
 			// Calculator Equation Combo Box - options
-			comboBox_Equation.Items.Add(FlowCalculator.EEquation.CLASSICAL);
+			comboBox_Equation.Items.Add(FlowCalculator.EEquation.CLASSIC);
 			comboBox_Equation.Items.Add(FlowCalculator.EEquation.UNIVERSAL);
 			comboBox_Equation.SelectedIndex = 1;
 
@@ -143,41 +143,41 @@ namespace LFE_Sample
 			
 
 			// Calculator Mass Flow Rate Units Combo Box - options
-			comboBoxMassFlowRateUnits.Items.Add(FlowCalculator.EMassUnits.GRAM);
-			comboBoxMassFlowRateUnits.Items.Add(FlowCalculator.EMassUnits.KILOGRAM);
-			comboBoxMassFlowRateUnits.Items.Add(FlowCalculator.EMassUnits.POUND);
+			comboBoxMassFlowRateUnits.Items.Add(FlowCalculator.EMassUnits.POUNDS);
+			comboBoxMassFlowRateUnits.Items.Add(FlowCalculator.EMassUnits.KILOGRAMS);
+			comboBoxMassFlowRateUnits.Items.Add(FlowCalculator.EMassUnits.GRAMS);
 			comboBoxMassFlowRateUnits.SelectedIndex = 0;
 
 			// Calculator Mass Flow Rate Time Units Combo Box - options
-			comboBox_MassFlowRateTimeUnits.Items.Add(FlowCalculator.ETimeUnits.SECOND);
-			comboBox_MassFlowRateTimeUnits.Items.Add(FlowCalculator.ETimeUnits.MINUTE);
-			comboBox_MassFlowRateTimeUnits.Items.Add(FlowCalculator.ETimeUnits.HOUR);
+			comboBox_MassFlowRateTimeUnits.Items.Add(FlowCalculator.ETimeUnits.PER_SECOND);
+			comboBox_MassFlowRateTimeUnits.Items.Add(FlowCalculator.ETimeUnits.PER_MINUTE);
+			comboBox_MassFlowRateTimeUnits.Items.Add(FlowCalculator.ETimeUnits.PER_HOUR);
 			comboBox_MassFlowRateTimeUnits.SelectedIndex = 1;
 
 			// Calculator Vol Flow Rate Volume Units Combo Box - options
-			comboBox_VolFlowRateVolUnits.Items.Add(FlowCalculator.EVolumeUnits.MILLI_LITER);
-			comboBox_VolFlowRateVolUnits.Items.Add(FlowCalculator.EVolumeUnits.LITER);
-			comboBox_VolFlowRateVolUnits.Items.Add(FlowCalculator.EVolumeUnits.CUBIC_METER);
-			comboBox_VolFlowRateVolUnits.Items.Add(FlowCalculator.EVolumeUnits.STANDARD_CUBIC_FOOT);
+			comboBox_VolFlowRateVolUnits.Items.Add(FlowCalculator.EVolumeUnits.LITERS);
+			comboBox_VolFlowRateVolUnits.Items.Add(FlowCalculator.EVolumeUnits.CUBIC_METERS);
+			comboBox_VolFlowRateVolUnits.Items.Add(FlowCalculator.EVolumeUnits.CUBIC_CENTIMETERS);
+			comboBox_VolFlowRateVolUnits.Items.Add(FlowCalculator.EVolumeUnits.CUBIC_FEET);
 			comboBox_VolFlowRateVolUnits.SelectedIndex = 3;
 
 			// Calculator Vol Flow Rate Time Units Combo Box - options
-			comboBox_VolFlowRateTimeUnits.Items.Add(FlowCalculator.ETimeUnits.SECOND);
-			comboBox_VolFlowRateTimeUnits.Items.Add(FlowCalculator.ETimeUnits.MINUTE);
-			comboBox_VolFlowRateTimeUnits.Items.Add(FlowCalculator.ETimeUnits.HOUR);
+			comboBox_VolFlowRateTimeUnits.Items.Add(FlowCalculator.ETimeUnits.PER_SECOND);
+			comboBox_VolFlowRateTimeUnits.Items.Add(FlowCalculator.ETimeUnits.PER_MINUTE);
+			comboBox_VolFlowRateTimeUnits.Items.Add(FlowCalculator.ETimeUnits.PER_HOUR);
 			comboBox_VolFlowRateTimeUnits.SelectedIndex = 1;
 
 			// Calculator Vol Flow Rate Std Volume Units Combo Box - options
-			comboBox_VolFlowRateStdUnits.Items.Add(FlowCalculator.EVolumeUnits.MILLI_LITER);
-			comboBox_VolFlowRateStdUnits.Items.Add(FlowCalculator.EVolumeUnits.LITER);
-			comboBox_VolFlowRateStdUnits.Items.Add(FlowCalculator.EVolumeUnits.CUBIC_METER);
-			comboBox_VolFlowRateStdUnits.Items.Add(FlowCalculator.EVolumeUnits.STANDARD_CUBIC_FOOT);
+			comboBox_VolFlowRateStdUnits.Items.Add(FlowCalculator.EVolumeUnits.LITERS);
+			comboBox_VolFlowRateStdUnits.Items.Add(FlowCalculator.EVolumeUnits.CUBIC_METERS);
+			comboBox_VolFlowRateStdUnits.Items.Add(FlowCalculator.EVolumeUnits.CUBIC_CENTIMETERS);
+			comboBox_VolFlowRateStdUnits.Items.Add(FlowCalculator.EVolumeUnits.CUBIC_FEET);
 			comboBox_VolFlowRateStdUnits.SelectedIndex = 3;
 
 			// Calculator Vol Flow Rate Std Time Units Combo Box - options
-			comboBox_VolFlowRateStdTimeUnits.Items.Add(FlowCalculator.ETimeUnits.SECOND);
-			comboBox_VolFlowRateStdTimeUnits.Items.Add(FlowCalculator.ETimeUnits.MINUTE);
-			comboBox_VolFlowRateStdTimeUnits.Items.Add(FlowCalculator.ETimeUnits.HOUR);
+			comboBox_VolFlowRateStdTimeUnits.Items.Add(FlowCalculator.ETimeUnits.PER_SECOND);
+			comboBox_VolFlowRateStdTimeUnits.Items.Add(FlowCalculator.ETimeUnits.PER_MINUTE);
+			comboBox_VolFlowRateStdTimeUnits.Items.Add(FlowCalculator.ETimeUnits.PER_HOUR);
 			comboBox_VolFlowRateStdTimeUnits.SelectedIndex = 1;
 
 			// Std Cond Temp
@@ -849,7 +849,7 @@ namespace LFE_Sample
 		// save a file
 		private void OnClickSaveFile(object sender, RoutedEventArgs e)
 		{
-			// Save first writes the window's current units, coefficients and standard-condition
+			// Save first writes the window's current units, equation, coefficients and standard-condition
 			// choice into vflow, so the file matches the screen. Only the coefficient set for the
 			// selected equation is updated.
 			SaveFileDialog dlgFile = new SaveFileDialog();
@@ -898,6 +898,8 @@ namespace LFE_Sample
 				vflow.PressureAbs_Units = (Ralrolor.VFI.FlowCalculator.EPressureUnits)i_IndexAbsUnits;         // put the index in calculator property
 
 				vflow.Temperature_Units = (Ralrolor.VFI.FlowCalculator.ETemperatureUnits)comboBox_temp_units.SelectedIndex;           // put the index in calculator property
+
+				vflow.Equation = (Ralrolor.VFI.FlowCalculator.EEquation)comboBox_Equation.SelectedIndex;       // put the index in calculator property
 
 				// get the values in the text boxes
 				if (comboBox_Equation.SelectedIndex == 1) 
@@ -1396,6 +1398,8 @@ namespace LFE_Sample
 			i_IndexEquation = comboBox_Equation.SelectedIndex;          // int selected index
 			if (b_connected == true)
 			{
+				vflow.Equation = (Ralrolor.VFI.FlowCalculator.EEquation)i_IndexEquation;	// pass to calculator controller
+
 				// update to reflect the correct default coefficient values
 
 				// if classical (index = 0)

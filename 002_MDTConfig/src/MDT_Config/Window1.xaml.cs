@@ -6,6 +6,7 @@ using System.Windows.Input;
 using System.Windows.Threading;
 using System.Threading;
 using Ralrolor;
+using MSP = Ralrolor.MSP;
 
 namespace MDT_Config
 {
@@ -116,7 +117,7 @@ namespace MDT_Config
         private void OnClickConnect(object sender, RoutedEventArgs e)
         {
             bool pport_OK = false;
-            msp_GetMeas.Cmd_Operation = MSP.CMD_GET_MEAS.EGetMeasOperation.GET_MEAS_OP_ONCE;
+            msp_GetMeas.Cmd_Operation = MSP.CMD_GET_MEAS.EGetMeasOperation.MEASUREMENT;
             MSP.CCMD per_GetMeas = msp_GetMeas;
             // This resets to false on every click. It becomes true again only after the port has
             // opened and all three sensors have been found.
@@ -165,19 +166,19 @@ namespace MDT_Config
                         mdt500 = devices[0];
                         devices = null;
 
-                        // EPI is taken as the first module of type EPT in the pressure class. Its
+                        // EPI is taken as the first module of type EPI in the measurement class. Its
                         // channel 1 is read as differential pressure and channel 2 as absolute
                         // pressure.
-                        modules = mdt500.SelectModules(CModule.EModuleClass.MODCLASS_PRESSURE, CModule.EModuleType.MODTYPE_EPT);
+                        modules = mdt500.SelectModules(CModule.EModuleClass.MEASUREMENT_SIMULATION, CModule.EModuleType.MEAS_EPI);
                         if (modules.Length < 1)
                         {
                             throw new Exception("EPI not found");
                         }
                         epi = modules[0];
 
-                        // ERI is also looked up under the pressure class, with the RTD temperature
+                        // ERI is also looked up under the measurement class, with the ERI
                         // type. Its channel 1 is the temperature sensor.
-                        modules = mdt500.SelectModules(CModule.EModuleClass.MODCLASS_PRESSURE, CModule.EModuleType.MODTYPE_TEMPerature_RTD);
+                        modules = mdt500.SelectModules(CModule.EModuleClass.MEASUREMENT_SIMULATION, CModule.EModuleType.MEAS_ERI);
                         if (modules.Length < 1)
                         {
                             throw new Exception("ERI not found");
@@ -187,9 +188,9 @@ namespace MDT_Config
                         modules = null;
 
                         // get sensors open
-                        dp_sensor = epi.SSensor(CSensor.ECMSChannel.CMSCHANNEL1);
-                        abs_sensor = epi.SSensor(CSensor.ECMSChannel.CMSCHANNEL2);
-                        temp_sensor = eri.SSensor(CSensor.ECMSChannel.CMSCHANNEL1);
+                        dp_sensor = epi.SSensor(CSensor.ECMSChannel.CHANNEL_1);
+                        abs_sensor = epi.SSensor(CSensor.ECMSChannel.CHANNEL_2);
+                        temp_sensor = eri.SSensor(CSensor.ECMSChannel.CHANNEL_1);
 
                         b_connected = true;
                     }
@@ -219,6 +220,7 @@ namespace MDT_Config
                         f_abs = msp_GetMeas.Channel2.Rsp_Measurement;
 
                         msp_GetMeas.Cmd_DestAddress = eri.Address;
+                        msp_GetMeas.Channel2.Cmd_EnableChannel = false;    // the ERI has no channel 2: clear the enable left by the abs read
                         mspchan = msp_GetMeas.Channel1;
                         mspchan.Cmd_EnableChannel = true;
                         mcomm.Transact(ref per_GetMeas, 3);
@@ -476,7 +478,7 @@ namespace MDT_Config
                 {
                     // The filter type is written before the time length, so the time is applied
                     // under the newly chosen filter.
-                    dp_sensor.FilterType = CSensor.EFilterType.FILTER_SMART;
+                    dp_sensor.FilterType = CSensor.EFilterType.SMART_DAMPENING;
                     dp_sensor.FilterTimeLength = f_dpdamptime;
                 }
                 catch (Exception ex)
@@ -488,7 +490,7 @@ namespace MDT_Config
             {
                 try
                 {
-                    dp_sensor.FilterType = CSensor.EFilterType.FILTER_EXPONENTIAL;
+                    dp_sensor.FilterType = CSensor.EFilterType.EXPONENTIAL_DAMPENING;
                     dp_sensor.FilterTimeLength = f_dpdamptime;
                 }
                 catch (Exception ex)
@@ -507,7 +509,7 @@ namespace MDT_Config
             {
                 try
                 {
-                    abs_sensor.FilterType = CSensor.EFilterType.FILTER_SMART;
+                    abs_sensor.FilterType = CSensor.EFilterType.SMART_DAMPENING;
                     abs_sensor.FilterTimeLength = f_absdamptime;
                 }
                 catch (Exception ex)
@@ -519,7 +521,7 @@ namespace MDT_Config
             {
                 try
                 {
-                    abs_sensor.FilterType = CSensor.EFilterType.FILTER_EXPONENTIAL;
+                    abs_sensor.FilterType = CSensor.EFilterType.EXPONENTIAL_DAMPENING;
                     abs_sensor.FilterTimeLength = f_absdamptime;
                 }
                 catch (Exception ex)
@@ -538,7 +540,7 @@ namespace MDT_Config
             {
                 try
                 {
-                    temp_sensor.FilterType = CSensor.EFilterType.FILTER_SMART;
+                    temp_sensor.FilterType = CSensor.EFilterType.SMART_DAMPENING;
                     temp_sensor.FilterTimeLength = f_tempdamptime;
                 }
                 catch (Exception ex)
@@ -550,7 +552,7 @@ namespace MDT_Config
             {
                 try
                 {
-                    temp_sensor.FilterType = CSensor.EFilterType.FILTER_EXPONENTIAL;
+                    temp_sensor.FilterType = CSensor.EFilterType.EXPONENTIAL_DAMPENING;
                     temp_sensor.FilterTimeLength = f_tempdamptime;
                 }
                 catch (Exception ex)
@@ -569,7 +571,7 @@ namespace MDT_Config
             // below.
             MSP.CCMD per_GetMeas;
 
-            msp_GetMeas.Cmd_Operation = MSP.CMD_GET_MEAS.EGetMeasOperation.GET_MEAS_OP_ONCE;
+            msp_GetMeas.Cmd_Operation = MSP.CMD_GET_MEAS.EGetMeasOperation.MEASUREMENT;
             per_GetMeas = msp_GetMeas;
 
             // Each channel is read in its own try block, so one failed transaction shows dashes
@@ -635,6 +637,7 @@ namespace MDT_Config
                 {
                     // read in the temp
                     msp_GetMeas.Cmd_DestAddress = eri.Address;
+                    msp_GetMeas.Channel2.Cmd_EnableChannel = false;    // the ERI has no channel 2: clear the enable left by the abs read
                     mspchan = msp_GetMeas.Channel1;
                     mspchan.Cmd_EnableChannel = true;
                     mcomm.Transact(ref per_GetMeas, 3);

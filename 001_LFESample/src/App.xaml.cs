@@ -1,0 +1,8 @@
+using System.Windows;
+
+namespace LFE_Sample
+{
+	public partial class App : Application
+	{
+	}
+}
