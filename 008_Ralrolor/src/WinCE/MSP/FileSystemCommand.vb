@@ -22,6 +22,7 @@ Friend MustInherit Class FileSystemCommand
 
         m_p1 = parameter1
         m_p2 = parameter2
+        m_type = type
 
         ' The layout is "D" or "F", a tab, ASCII parameter1, an optional tab plus parameter2, an
         ' optional tab plus one data byte, and a closing zero. For example, File "\x" gives

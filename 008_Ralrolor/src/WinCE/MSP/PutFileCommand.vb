@@ -165,9 +165,9 @@ Friend NotInheritable Class PutFileCommand
                 ' Each data message carries at most 251 bytes. For example, a 600-byte file goes
                 ' as 251 (First), 251 (Mid) and 98 (Last).
                 Dim toFill As Integer = 251
-                If Me.m_toSend < toFill Then
+                If Me.m_toSend <= toFill Then
                     toFill = CInt(Me.m_toSend)
-                    ' A short remainder makes the message Last, except for a single unfragmented
+                    ' A remainder that fits one message makes it Last, except for a single unfragmented
                     ' message.
                     If position <> Datapack.FragmentPosition.NotFragmented Then
                         position = Datapack.FragmentPosition.Last

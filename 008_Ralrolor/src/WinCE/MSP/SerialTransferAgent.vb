@@ -210,7 +210,7 @@ Friend Class SerialTransferAgent
                 ' The status check covers only the last packet left in the buffer.
                 m_commu.PortFlush()
                 currentCommand.OnCommandFailure()
-                Throw New Exception("Bad general status: " & nextMessage(8))
+                Throw New Exception("Bad general status: " & responseBuffer(8))
             End If
 
             ' bytesToRead_ is the size of the last packet read. Extra fragments are requested only
