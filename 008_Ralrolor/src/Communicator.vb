@@ -260,6 +260,15 @@ Public Class Communicator
     End Function
 
     ''' <summary>
+    ''' True while a port opened by PortOpen is open.
+    ''' </summary>
+    Public ReadOnly Property IsOpen() As Boolean
+        Get
+            Return oSerial.IsOpen
+        End Get
+    End Property
+
+    ''' <summary>
     ''' Accepts 1 to 255 and builds the name from the number, so 3 becomes "COM3". The lock is held
     ''' while delegating, so both steps run as one operation.
     ''' </summary>
@@ -308,7 +317,7 @@ Public Class Communicator
                     .PortName = sPortName
                     .BaudRate = dwBaudRate
                     .DataBits = 8
-                    .DiscardNull = False
+                    ' DiscardNull stays at its default, False: Mono's SerialPort throws on any set of it.
                     .DtrEnable = False
                     ' The encoding only affects SerialPort's text methods; all traffic in this
                     ' class goes through the byte-array Read and Write.
@@ -393,7 +402,7 @@ Public Class Communicator
     ''' TransactIteration calls this before writing, so a closed port fails there with nothing sent.
     ''' </summary>
     <System.Runtime.InteropServices.ComVisible(False)> _
-    Private Sub PortFlush()
+    Friend Sub PortFlush()
         Using tempLock As Ralrolor.Threading.LockToken = commuLock.Lock
             'check to see that we even have an open port
             If oSerial.IsOpen = False Then
@@ -424,7 +433,7 @@ Public Class Communicator
     ''' pNumBytes to 0 before throwing.
     ''' </summary>
     <System.Runtime.InteropServices.ComVisible(False)> _
-    Private Sub PortRead(ByRef pRxBuffer() As Byte, _
+    Friend Sub PortRead(ByRef pRxBuffer() As Byte, _
                          ByRef pNumBytes As Integer, _
                          ByVal dwTimeout As Integer)
         Using tempLock As Ralrolor.Threading.LockToken = commuLock.Lock
@@ -562,7 +571,7 @@ Public Class Communicator
     ''' changed.
     ''' </summary>
     <System.Runtime.InteropServices.ComVisible(False)> _
-    Private Sub PortWrite(ByRef pTxBuffer() As Byte, _
+    Friend Sub PortWrite(ByRef pTxBuffer() As Byte, _
                           ByVal dwNumBytes As Integer, _
                           ByVal dwTimeout As Integer)
         Using tempLock As Ralrolor.Threading.LockToken = commuLock.Lock
@@ -1366,6 +1375,15 @@ Public Class Communicator
                     comAddr = 0
                     countOuter = 0
                 End If
+            End If
+
+            ' A WinCE handheld answers as a user-interface module: it is the whole device.
+            If countOuter > 0 AndAlso cmd.Info_MainSummary.Rsp_ModuleClass = CModule.EModuleClass.CONTROL_USER_INTERFACE Then
+                _Devices = New CDevice() {New WinCEDevice(Me)}
+                _WorkerThreadAbortFlag = False
+                _WorkerThreadStatus = EWorkerThreadStatus.COMPLETED_SUCCESSFULLY
+                _WorkerThreadLastMessage = "Complete"
+                Exit Sub
             End If
 
             'save off the first device we've seen if the one we found is in the specified address range
@@ -2370,6 +2388,13 @@ Public Class Communicator
         Array.Sort(out2)
 
         Return out2
+    End Function
+
+    ''' <summary>
+    ''' The devices that SelectDevices(SearchString) finds and that are of type T, such as WinCEDevice.
+    ''' </summary>
+    Public Function SelectDevices(Of T As CDevice)(ByVal SearchString As String) As T()
+        Return SelectDevices(SearchString).OfType(Of T)().ToArray()
     End Function
 
     ''' <summary>

@@ -6,7 +6,7 @@ Namespace WinCE
     Public NotInheritable Class DirectoryInfo
         Inherits FileSystemInfo
 
-        Public Sub New(ByVal owner As WinCE.WinCEDevice, ByVal path As String)
+        Public Sub New(ByVal owner As WinCEDevice, ByVal path As String)
             If path Is Nothing Then Throw New ArgumentNullException
             path = path.Trim
             If path = String.Empty Then Throw New ArgumentException
@@ -29,7 +29,7 @@ Namespace WinCE
             End If
 
             ' The parent folder must exist on the device before the attributes query is sent.
-            If owner.Directory.Exists(System.IO.Path.GetDirectoryName(path)) = False Then Throw New ArgumentException("Directory does not exist")
+            If owner.Directory.Exists(DevicePath.GetDirectoryName(path)) = False Then Throw New ArgumentException("Directory does not exist")
 
             Dim params As New MSP.FileAttributesCommand(path)
             Dim response = owner.Agent.SendData(params)
@@ -56,14 +56,14 @@ Namespace WinCE
                 _fullName = path
                 _lastAccessTime = t.LastAccessTime
                 _lastWriteTime = t.LastWriteTime
-                _name = System.IO.Path.GetFileName(path)
+                _name = DevicePath.GetFileName(path)
                 ' Only an existing directory gets a device reference, and GetFileSystemInfos
                 ' relies on it.
                 _device = owner
             End If
         End Sub
 
-        Private _device As WinCE.WinCEDevice
+        Private _device As WinCEDevice
 
         ''' <summary>
         ''' Directories come first in the result, then files. Each entry makes its own device query
