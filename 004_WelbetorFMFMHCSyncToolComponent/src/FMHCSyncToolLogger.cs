@@ -447,6 +447,9 @@ namespace Welbetor.FM.FMHCSyncTool.Component
                 case LogType.CREATEDBINFO:
                     _logMsg = CREATEDBINFOSTR;
                     break;
+                case LogType.DebugLog:
+                    _logMsg = "DEBUG";
+                    break;
             }
         }
     }
@@ -479,6 +482,18 @@ namespace Welbetor.FM.FMHCSyncTool.Component
         /// <summary>
         /// 新規DBログ
         /// </summary>
-        CREATEDBINFO
+        CREATEDBINFO,
+        /// <summary>
+        /// Debug log, written with its own tag
+        /// </summary>
+        DebugLog,
+        // Names the window's code writes: each is the member it is set to, under a second name.
+        Information = INFO,
+        WarnLog = WARN,
+        ErrorLog = ERROR,
+        Failure = ERROR,
+        TranslateLog = DCFTOFMDBINFO,
+        ExportFileLog = DCFTODNSINFO,
+        FMDBCreateLog = CREATEDBINFO
     }
 }

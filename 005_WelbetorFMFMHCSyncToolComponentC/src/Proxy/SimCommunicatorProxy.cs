@@ -154,7 +154,7 @@ namespace Welbetor.FM.FMHCSyncTool.Component.Comm.Proxy
                         {
                             // The task runs outside the queue lock, so callers can keep enqueueing
                             // while a slow request is being handled.
-                            task(m_commLib);
+                            task.Invoke(m_commLib);
                         }
 
                         // Sleeping 10 ms each pass keeps an empty queue from spinning the CPU; it
