@@ -7,7 +7,7 @@ namespace Welbetor.FM.FMHCSyncTool.Component.Tests
 {
     /// <summary>
     /// Starts the handheld stand-in (stubs/Handheld/start.sh) on a temporary folder that holds the
-    /// DCF files of tests/data under \Storage Card\HHH\MPT\XTR\Library, and stops it afterwards.
+    /// DCF files of two devices (FieldMateStandIn.WriteDcf) under \Storage Card\HHH\MPT\XTR\Library, and stops it afterwards.
     /// The test process needs LD_PRELOAD=stubs/serial/libptyshim.so for SerialPort to open the pty.
     /// </summary>
     public sealed class HandheldStandIn : IDisposable
@@ -21,11 +21,11 @@ namespace Welbetor.FM.FMHCSyncTool.Component.Tests
         {
             string library = Path.Combine(Folder, "Storage Card", "HHH", "MPT", "XTR", "Library");
             Directory.CreateDirectory(Path.Combine(library, "Plant"));
-            File.Copy(TestData.File("PT101.dcf"), Path.Combine(library, "PT101.dcf"));
-            File.Copy(TestData.File("FT201.dcf"), Path.Combine(library, "Plant", "FT201.dcf"));
+            FieldMateStandIn.WriteDcf(Path.Combine(library, "PT101.dcf"), true);
+            FieldMateStandIn.WriteDcf(Path.Combine(library, "Plant", "FT201.dcf"), false);
             File.WriteAllText(Path.Combine(library, "readme.txt"), "not a DCF file");
 
-            var start = new ProcessStartInfo("bash", "\"" + Path.Combine(TestData.Repo, "stubs", "Handheld", "start.sh") + "\" \"" + Folder + "\"");
+            var start = new ProcessStartInfo("bash", "\"" + Path.Combine(FieldMateStandIn.Repo, "stubs", "Handheld", "start.sh") + "\" \"" + Folder + "\"");
             start.UseShellExecute = false;
             start.RedirectStandardOutput = true;
             m_script = Process.Start(start);

@@ -4,14 +4,13 @@ using System.Linq;
 using Welbetor.FM.FMHCSyncTool.Component.Comm;
 using Xunit;
 
-[assembly: CollectionBehavior(DisableTestParallelization = true)]
-
 namespace Welbetor.FM.FMHCSyncTool.Component.Tests
 {
     /// <summary>
     /// The handheld jobs through the proxy CommunicatorProxyFactory hands out, as App.xaml.cs and the
     /// window's update request use it, on the handheld stand-in.
     /// </summary>
+    [Collection("FMHCSyncTool")]
     public class HandheldTests : IClassFixture<HandheldStandIn>
     {
         private readonly HandheldStandIn m_handheld;
@@ -35,7 +34,7 @@ namespace Welbetor.FM.FMHCSyncTool.Component.Tests
                 string[] files = m_hc.GetFiles(HandheldStandIn.LibraryPath, "*.dcf", SearchOption.AllDirectories, ref error);
 
                 Assert.Equal(0, error);
-                Assert.Equal(new[] { HandheldStandIn.LibraryPath + @"\Plant\FT201.dcf", HandheldStandIn.LibraryPath + @"\PT101.dcf" }, files.OrderBy(f => f, StringComparer.Ordinal));
+                Assert.Equal(new[] { HandheldStandIn.LibraryPath + @"\PT101.dcf", HandheldStandIn.LibraryPath + @"\Plant\FT201.dcf" }, files.OrderBy(f => f, StringComparer.Ordinal));
                 string workspace = new FMHCSyncDataUtility().GetWorkspaceFolder();
                 foreach (string file in files)
                 {
@@ -52,7 +51,12 @@ namespace Welbetor.FM.FMHCSyncTool.Component.Tests
             finally
             {
                 m_hc.DisConnect();
-                Directory.Delete(new FMHCSyncDataUtility().GetWorkspaceFolder(), true);
+                // As App.xaml.cs does on exit.
+                string workspace = new FMHCSyncDataUtility().GetWorkspaceFolder();
+                if (Directory.Exists(workspace))
+                {
+                    Directory.Delete(workspace, true);
+                }
             }
 
             Assert.Equal(new[] { "FT201", "PT101" }, hcData.GetDataChildren().Select(d => d.DeviceTag).OrderBy(t => t));
@@ -96,6 +100,7 @@ namespace Welbetor.FM.FMHCSyncTool.Component.Tests
     }
 
     /// <summary>No port named "Field Communicator": Connect reports the missing handheld.</summary>
+    [Collection("FMHCSyncTool")]
     public class NoHandheldTests
     {
         [Fact]
