@@ -10,7 +10,7 @@ namespace Welbetor.FM.FMHCSyncTool.Component
         /// <summary>
         /// Most device records the local FieldMate DB takes; at this count no new record is created.
         /// </summary>
-        public const int MAX_FMDB_DATA_COUNT = 9999;
+        public const int MAX_FMDB_DATA_COUNT = 10000;
 
         /// <summary>
         /// LocalCommunicator's key for the folder that holds a device's DeviceInfo records.
