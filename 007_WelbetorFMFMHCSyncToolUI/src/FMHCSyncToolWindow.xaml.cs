@@ -242,7 +242,7 @@ namespace Welbetor.FM.FMHCSyncTool.UI
             }
             else
             {
-                MessageBox.Show(Properties.Resources.Msg_FileisnotFound, Properties.Resources.AppTitle, MessageBoxButton.OK);
+                MessageBox.Show(string.Format(Properties.Resources.Msg_FileisnotFound, openFileName), Properties.Resources.AppTitle, MessageBoxButton.OK);
             }
         }
 

@@ -42,7 +42,12 @@ namespace Welbetor.FM.FMHCSyncTool.UI.Converter
             {
                 return DependencyProperty.UnsetValue;
             }
-            // Returns the named member regardless of whether value is true or false.
+            // Only a check sets the named member; the uncheck of the other radio button of the
+            // group leaves the source as it is.
+            if (!(value is bool) || !(bool)value)
+            {
+                return Binding.DoNothing;
+            }
             return Enum.Parse(targetType, checkValue);
         }
     }

@@ -42,10 +42,10 @@ namespace Welbetor.FM.FMHCSyncTool.UI.Dlg
                 {
                     viewModel.UserSelectedData = viewModel.CreateData;
                 }
-                else // データを選択するボタンの場合
+                else if (ListView.SelectedIndex != -1) // データを選択するボタンの場合
                 {
-                    // With no row selected the index is -1, and what GetSelectDBData returns for
-                    // that depends on the view model.
+                    // With no row selected UserSelectedData stays null, which the caller treats
+                    // as a skip.
                     viewModel.UserSelectedData = viewModel.GetSelectDBData(ListView.SelectedIndex);
                 }
             }

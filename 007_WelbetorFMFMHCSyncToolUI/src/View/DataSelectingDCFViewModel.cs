@@ -96,10 +96,9 @@ namespace Welbetor.FM.FMHCSyncTool.UI.View
 			set
 			{
 				m_isConnecting      = value;
-				// This setter always passes false while connecting, because IsEnableNextButton
-				// ands its value with !IsConnecting; the button is turned back on only by a later
-				// status update.
-				IsEnableNextButton  = m_isConnecting;
+				// Next is off while connecting (IsEnableNextButton ands its value with
+				// !IsConnecting) and follows the checked handheld items once the connection ends.
+				IsEnableNextButton  = m_rootData.GetDataChildren()[0].GetDataChildren().Exists(match => match.UserCheckStatus);
 				OnPropertcyChanged("IsConnecting");
 			}
 		}
@@ -501,7 +500,7 @@ namespace Welbetor.FM.FMHCSyncTool.UI.View
 							// FileSave
 							m_windowMethod.Translate2SelectedDCFDataForExportView();
 						}
-						else if(SelectingDataType == SelectDataType.Register)
+						else if(SelectingDataType == SelectDataType.MaintenanceInfo)
 						{
 							var dataUtil = new FMHCSyncDataUtility();
 							if(dataUtil.IsinstalledFMAdvance)
@@ -631,13 +630,13 @@ namespace Welbetor.FM.FMHCSyncTool.UI.View
 		private void HCConnectRquest(CommunicatorProxy _hcCom)
 		{
 			// Open connection
-			Logger.WriteLog(LogType.Information, Logger.LogFileName, Logger.UserName, "Connect to HC");
+			Logger.WriteLog(LogType.INFO, Logger.LogFileName, Logger.UserName, "Connect to HC");
 			var retErrorCode = _hcCom.Connect();
 			// Only error code 2 is handled as a connection failure here; any other result falls
 			// through to the IsConnected check in the caller.
 			if(retErrorCode == 2)
 			{
-				Logger.WriteLog(LogType.Failure, Logger.LogFileName, Logger.UserName, Logger.MSG_COMMUNICATIONERROR);
+				Logger.WriteLog(LogType.ERROR, Logger.LogFileName, Logger.UserName, Logger.MSG_COMMUNICATIONERROR);
 				IsConnecting = false;
 
 				m_windowMethod.ShowMessage(Resources.Msg_NotConnect_Error, MessageBoxImage.Error);
@@ -653,7 +652,7 @@ namespace Welbetor.FM.FMHCSyncTool.UI.View
 		/// <param name="_hcCom">HARTCommonの起動によるコネクションベースオブジェクト</param>
 		private void HCDisConnectRequest(CommunicatorProxy _hcCom)
 		{
-			Logger.WriteLog(LogType.Information, Logger.LogFileName, Logger.UserName, "DisConnect to HC");
+			Logger.WriteLog(LogType.INFO, Logger.LogFileName, Logger.UserName, "DisConnect to HC");
 			_hcCom.DisConnect();
 		}
 
@@ -669,7 +668,7 @@ namespace Welbetor.FM.FMHCSyncTool.UI.View
 			var taskData = Task.Factory.StartNew(
 				(param) =>
 				{
-					Logger.WriteLog(LogType.Information, Logger.LogFileName, Logger.UserName, "Update Thread Start");
+					Logger.WriteLog(LogType.INFO, Logger.LogFileName, Logger.UserName, "Update Thread Start");
 					HCConnectRquest(_hcCom);
 					// Sets the flag from the real connection state, so a failed connect skips the
 					// transfer and goes straight to the continuation.
@@ -677,11 +676,11 @@ namespace Welbetor.FM.FMHCSyncTool.UI.View
 
 					if(IsConnecting)
 					{
-						Logger.WriteLog(LogType.Information, Logger.LogFileName, Logger.UserName, "Success to Connect");
+						Logger.WriteLog(LogType.INFO, Logger.LogFileName, Logger.UserName, "Success to Connect");
 						
 						var fieldMateData = m_rootData.GetDataChildren()[1];
 						UpdateLocalData(fieldMateData);
-						Logger.WriteLog(LogType.Information, Logger.LogFileName, Logger.UserName, "Complete to get FieldMate data");
+						Logger.WriteLog(LogType.INFO, Logger.LogFileName, Logger.UserName, "Complete to get FieldMate data");
 
 						var hcData = m_rootData.GetDataChildren()[0];
 						// Old handheld entries are cleared before fetching, so a partial transfer
@@ -767,7 +766,7 @@ namespace Welbetor.FM.FMHCSyncTool.UI.View
 					retErrorCode = _comProxy.CopyFilesFromHC(file, fileName.ToString());
 					if(retErrorCode != 0)
 					{
-						Logger.WriteLog(LogType.Failure, Logger.LogFileName, Logger.UserName, String.Format("File Copy Failed={0}", file));
+						Logger.WriteLog(LogType.ERROR, Logger.LogFileName, Logger.UserName, String.Format("File Copy Failed={0}", file));
 						m_windowMethod.ShowMessage(Resources.Msg_NotConnect_Error, MessageBoxImage.Error);
 						m_windowMethod.CloseWindow();
 						return;
@@ -790,7 +789,7 @@ namespace Welbetor.FM.FMHCSyncTool.UI.View
 			}
 			else
 			{
-				Logger.WriteLog(LogType.Failure, Logger.LogFileName, Logger.UserName, String.Format("Get File Failed={0}", _dirName));
+				Logger.WriteLog(LogType.ERROR, Logger.LogFileName, Logger.UserName, String.Format("Get File Failed={0}", _dirName));
 				m_windowMethod.ShowMessage(Resources.Msg_NotConnect_Error, MessageBoxImage.Error);
 				m_windowMethod.CloseWindow();
 			}

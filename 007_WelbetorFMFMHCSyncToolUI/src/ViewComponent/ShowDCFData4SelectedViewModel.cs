@@ -485,7 +485,7 @@ namespace Welbetor.FM.FMHCSyncTool.UI.ViewComponent
                     String appendStr = "";
                     // ログを出力する
                     m_logger.CreateLogMessage4CreateNewDB(fmdbData, out appendStr);
-                    m_logger.WriteLog(LogType.FMDBCreateLog,
+                    m_logger.WriteLog(LogType.CREATEDBINFO,
                                                 m_logger.LogFileName,
                                                 m_logger.UserName,
                                                 appendStr);
@@ -645,7 +645,7 @@ namespace Welbetor.FM.FMHCSyncTool.UI.ViewComponent
                     String appendStr = "";
                     m_logger.CreateLogMessage4DCFTranslate(m_data, _fmdbData, out appendStr);
 
-                    m_logger.WriteLog(LogType.TranslateLog,
+                    m_logger.WriteLog(LogType.DCFTOFMDBINFO,
                                                 m_logger.LogFileName,
                                                 m_logger.UserName,
                                                 appendStr);
@@ -719,13 +719,12 @@ namespace Welbetor.FM.FMHCSyncTool.UI.ViewComponent
                     // 完全な出力ファイルパスが決定し、ファイルが存在し、
                     // <DoOverWrite>がまだtrueでなければ、このメソッドを実行する
                     bool isOverWriteFlg = true;
-                    // Once the user has answered Yes, _doOverWrite stays true, yet
-                    // ExecuteConfirmOverWrite never sets it, so the prompt still appears for each
-                    // existing file.
+                    // Once the user has chosen Copy and Replace with "Do this Next Item",
+                    // _doOverWrite stays true and later existing files are overwritten unasked.
                     if ( ((File.Exists( exportFileName) == true) )
                         && (_doOverWrite == false)  )
                     {
-                        // No leaves this file unwritten; Cancel additionally sets _doSkip for the
+                        // Skip leaves this file unwritten; Cancel additionally sets _doSkip for the
                         // remaining rows.
                         isOverWriteFlg = ExecuteConfirmOverWrite(exportFileName, ref _doOverWrite, ref _doSkip);
                     }
@@ -769,7 +768,7 @@ namespace Welbetor.FM.FMHCSyncTool.UI.ViewComponent
                 String logMsg = "";
                 // ArmFMHCSyncDataにまだ前回情報が残っているため、前回情報は渡さない
                 m_logger.CreateLogMessage4DCFTranslate(m_data, null, out logMsg);
-                m_logger.WriteLog(LogType.ExportFileLog,
+                m_logger.WriteLog(LogType.DCFTODNSINFO,
                                             m_logger.LogFileName,
                                             m_logger.UserName,
                                             logMsg);
@@ -792,20 +791,18 @@ namespace Welbetor.FM.FMHCSyncTool.UI.ViewComponent
         {
             bool doOverWriteFlg = false;
 
-            // The resource message is appended straight after the bare file name, so it must read
-            // correctly following that name.
-            String confirmMessage = Path.GetFileName(_fileName) + UIProp.Resources.Msg_ConfirmOverwriteFile;
-
-            MessageBoxResult confirmResult = MessageBox.Show(confirmMessage, UIProp.Resources.AppTitle,
-                                                                          MessageBoxButton.YesNoCancel,
-                                                                          MessageBoxImage.Question);
-            // Only Yes returns true. No returns false alone; Cancel returns false and sets
-            // _doSkip.
-            if (confirmResult == MessageBoxResult.Yes)
+            // The copy-and-replace dialog asks the question for the bare file name.
+            DlgCopyReplaceFileViewModel confirmViewModel = new DlgCopyReplaceFileViewModel(Path.GetFileName(_fileName));
+            m_windowMethod.ShowOverWriteFileDlg(confirmViewModel);
+            DlgCopyAndReplaceResult confirmResult = confirmViewModel.UserSelectedResult;
+            // Only Copy returns true, and with "Do this Next Item" it sets _doOverWrite. Skip
+            // returns false alone; Cancel returns false and sets _doSkip.
+            if (confirmResult == DlgCopyAndReplaceResult.Copy)
             {
                 doOverWriteFlg = true;
+                _doOverWrite = confirmViewModel.DoSameFuncChecked;
             }
-            else if (confirmResult == MessageBoxResult.Cancel)
+            else if (confirmResult == DlgCopyAndReplaceResult.Cancel)
             {
                 _doSkip = true;
             }
@@ -831,7 +828,7 @@ namespace Welbetor.FM.FMHCSyncTool.UI.ViewComponent
             msgStr.Append(ProjDef.KIKK_TAB);
             msgStr.Append(appendStr);
 
-            m_logger.WriteLog(LogType.ErrorLog,
+            m_logger.WriteLog(LogType.ERROR,
                                         m_logger.LogFileName,
                                         m_logger.UserName,
                                         msgStr.ToString());
