@@ -630,13 +630,13 @@ namespace Welbetor.FM.FMHCSyncTool.UI.View
 		private void HCConnectRquest(CommunicatorProxy _hcCom)
 		{
 			// Open connection
-			Logger.WriteLog(LogType.INFO, Logger.LogFileName, Logger.UserName, "Connect to HC");
+			Logger.WriteLog(LogType.Information, Logger.LogFileName, Logger.UserName, "Connect to HC");
 			var retErrorCode = _hcCom.Connect();
 			// Only error code 2 is handled as a connection failure here; any other result falls
 			// through to the IsConnected check in the caller.
 			if(retErrorCode == 2)
 			{
-				Logger.WriteLog(LogType.ERROR, Logger.LogFileName, Logger.UserName, Logger.MSG_COMMUNICATIONERROR);
+				Logger.WriteLog(LogType.Failure, Logger.LogFileName, Logger.UserName, Logger.MSG_COMMUNICATIONERROR);
 				IsConnecting = false;
 
 				m_windowMethod.ShowMessage(Resources.Msg_NotConnect_Error, MessageBoxImage.Error);
@@ -652,7 +652,7 @@ namespace Welbetor.FM.FMHCSyncTool.UI.View
 		/// <param name="_hcCom">HARTCommonの起動によるコネクションベースオブジェクト</param>
 		private void HCDisConnectRequest(CommunicatorProxy _hcCom)
 		{
-			Logger.WriteLog(LogType.INFO, Logger.LogFileName, Logger.UserName, "DisConnect to HC");
+			Logger.WriteLog(LogType.Information, Logger.LogFileName, Logger.UserName, "DisConnect to HC");
 			_hcCom.DisConnect();
 		}
 
@@ -668,7 +668,7 @@ namespace Welbetor.FM.FMHCSyncTool.UI.View
 			var taskData = Task.Factory.StartNew(
 				(param) =>
 				{
-					Logger.WriteLog(LogType.INFO, Logger.LogFileName, Logger.UserName, "Update Thread Start");
+					Logger.WriteLog(LogType.Information, Logger.LogFileName, Logger.UserName, "Update Thread Start");
 					HCConnectRquest(_hcCom);
 					// Sets the flag from the real connection state, so a failed connect skips the
 					// transfer and goes straight to the continuation.
@@ -676,11 +676,11 @@ namespace Welbetor.FM.FMHCSyncTool.UI.View
 
 					if(IsConnecting)
 					{
-						Logger.WriteLog(LogType.INFO, Logger.LogFileName, Logger.UserName, "Success to Connect");
+						Logger.WriteLog(LogType.Information, Logger.LogFileName, Logger.UserName, "Success to Connect");
 						
 						var fieldMateData = m_rootData.GetDataChildren()[1];
 						UpdateLocalData(fieldMateData);
-						Logger.WriteLog(LogType.INFO, Logger.LogFileName, Logger.UserName, "Complete to get FieldMate data");
+						Logger.WriteLog(LogType.Information, Logger.LogFileName, Logger.UserName, "Complete to get FieldMate data");
 
 						var hcData = m_rootData.GetDataChildren()[0];
 						// Old handheld entries are cleared before fetching, so a partial transfer
@@ -766,7 +766,7 @@ namespace Welbetor.FM.FMHCSyncTool.UI.View
 					retErrorCode = _comProxy.CopyFilesFromHC(file, fileName.ToString());
 					if(retErrorCode != 0)
 					{
-						Logger.WriteLog(LogType.ERROR, Logger.LogFileName, Logger.UserName, String.Format("File Copy Failed={0}", file));
+						Logger.WriteLog(LogType.Failure, Logger.LogFileName, Logger.UserName, String.Format("File Copy Failed={0}", file));
 						m_windowMethod.ShowMessage(Resources.Msg_NotConnect_Error, MessageBoxImage.Error);
 						m_windowMethod.CloseWindow();
 						return;
@@ -789,7 +789,7 @@ namespace Welbetor.FM.FMHCSyncTool.UI.View
 			}
 			else
 			{
-				Logger.WriteLog(LogType.ERROR, Logger.LogFileName, Logger.UserName, String.Format("Get File Failed={0}", _dirName));
+				Logger.WriteLog(LogType.Failure, Logger.LogFileName, Logger.UserName, String.Format("Get File Failed={0}", _dirName));
 				m_windowMethod.ShowMessage(Resources.Msg_NotConnect_Error, MessageBoxImage.Error);
 				m_windowMethod.CloseWindow();
 			}

@@ -100,7 +100,7 @@ namespace Welbetor.FM.FMHCSyncTool.UI.View
                     if (Directory.Exists(ExportLocationViewModel.ExportLocationText) == false)
                     {
                         // write a log : directory is not existed.
-                        Logger.WriteLog(LogType.WARN, Logger.LogFileName, Logger.UserName, "Selected directory is not existed");
+                        Logger.WriteLog(LogType.WarnLog, Logger.LogFileName, Logger.UserName, "Selected directory is not existed");
 
                         // show message dialog : Please select a exist directory.
                         DlgMethod.ShowMessage(Resources.Msg_WarnIsExistDirectory, MessageBoxImage.Exclamation);

@@ -485,7 +485,7 @@ namespace Welbetor.FM.FMHCSyncTool.UI.ViewComponent
                     String appendStr = "";
                     // ログを出力する
                     m_logger.CreateLogMessage4CreateNewDB(fmdbData, out appendStr);
-                    m_logger.WriteLog(LogType.CREATEDBINFO,
+                    m_logger.WriteLog(LogType.FMDBCreateLog,
                                                 m_logger.LogFileName,
                                                 m_logger.UserName,
                                                 appendStr);
@@ -645,7 +645,7 @@ namespace Welbetor.FM.FMHCSyncTool.UI.ViewComponent
                     String appendStr = "";
                     m_logger.CreateLogMessage4DCFTranslate(m_data, _fmdbData, out appendStr);
 
-                    m_logger.WriteLog(LogType.DCFTOFMDBINFO,
+                    m_logger.WriteLog(LogType.TranslateLog,
                                                 m_logger.LogFileName,
                                                 m_logger.UserName,
                                                 appendStr);
@@ -768,7 +768,7 @@ namespace Welbetor.FM.FMHCSyncTool.UI.ViewComponent
                 String logMsg = "";
                 // ArmFMHCSyncDataにまだ前回情報が残っているため、前回情報は渡さない
                 m_logger.CreateLogMessage4DCFTranslate(m_data, null, out logMsg);
-                m_logger.WriteLog(LogType.DCFTODNSINFO,
+                m_logger.WriteLog(LogType.ExportFileLog,
                                             m_logger.LogFileName,
                                             m_logger.UserName,
                                             logMsg);
@@ -828,7 +828,7 @@ namespace Welbetor.FM.FMHCSyncTool.UI.ViewComponent
             msgStr.Append(ProjDef.KIKK_TAB);
             msgStr.Append(appendStr);
 
-            m_logger.WriteLog(LogType.ERROR,
+            m_logger.WriteLog(LogType.ErrorLog,
                                         m_logger.LogFileName,
                                         m_logger.UserName,
                                         msgStr.ToString());

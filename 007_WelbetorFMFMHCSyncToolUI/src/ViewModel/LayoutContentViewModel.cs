@@ -65,7 +65,7 @@ namespace Welbetor.FM.FMHCSyncTool.UI.ViewModel
             // Only the first returned path is used as the database root; the call must return at
             // least one path.
             string[] paths = _localData.ComProxy.GetDirectories("", "", 0, 0, 0, "");
-            Logger.WriteLog(LogType.INFO, Logger.LogFileName, Logger.UserName, string.Format("Get DB Path = {0}", paths[0]));
+            Logger.WriteLog(LogType.DebugLog, Logger.LogFileName, Logger.UserName, string.Format("Get DB Path = {0}", paths[0]));
             if (Directory.Exists(paths[0]) != false)
             {
                 // file select
@@ -110,7 +110,7 @@ namespace Welbetor.FM.FMHCSyncTool.UI.ViewModel
             }
             else
             {
-                Logger.WriteLog(LogType.ERROR, Logger.LogFileName, Logger.UserName, string.Format("Not Exist Directory = {0}", dnfPath[0]));
+                Logger.WriteLog(LogType.ErrorLog, Logger.LogFileName, Logger.UserName, string.Format("Not Exist Directory = {0}", dnfPath[0]));
             }
         }
         #endregion

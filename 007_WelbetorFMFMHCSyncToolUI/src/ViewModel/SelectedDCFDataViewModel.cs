@@ -180,7 +180,7 @@ namespace Welbetor.FM.FMHCSyncTool.UI.ViewModel
             // Set Window style
             m_windowMethod.TranslateWindowStyle(false);
             
-            Logger.WriteLog(LogType.INFO, Logger.LogFileName, Logger.UserName, "Start to translate data for Export");
+            Logger.WriteLog(LogType.DebugLog, Logger.LogFileName, Logger.UserName, "Start to translate data for Export");
             
             ProgressValue = 0;
             ProcSts = ProcessState.Run;
@@ -209,7 +209,7 @@ namespace Welbetor.FM.FMHCSyncTool.UI.ViewModel
 
             // reset windows style
             m_windowMethod.TranslateWindowStyle(true);
-            Logger.WriteLog(LogType.INFO, Logger.LogFileName, Logger.UserName, "Complete to translate data for Export");
+            Logger.WriteLog(LogType.DebugLog, Logger.LogFileName, Logger.UserName, "Complete to translate data for Export");
             
             ProgressValue = 0;
             UpdateMenuCommand();
