@@ -96,10 +96,9 @@ namespace Welbetor.FM.FMHCSyncTool.UI.View
 			set
 			{
 				m_isConnecting      = value;
-				// This setter always passes false while connecting, because IsEnableNextButton
-				// ands its value with !IsConnecting; the button is turned back on only by a later
-				// status update.
-				IsEnableNextButton  = m_isConnecting;
+				// Next is off while connecting (IsEnableNextButton ands its value with
+				// !IsConnecting) and follows the checked handheld items once the connection ends.
+				IsEnableNextButton  = m_rootData.GetDataChildren()[0].GetDataChildren().Exists(match => match.UserCheckStatus);
 				OnPropertcyChanged("IsConnecting");
 			}
 		}
@@ -501,7 +500,7 @@ namespace Welbetor.FM.FMHCSyncTool.UI.View
 							// FileSave
 							m_windowMethod.Translate2SelectedDCFDataForExportView();
 						}
-						else if(SelectingDataType == SelectDataType.Register)
+						else if(SelectingDataType == SelectDataType.MaintenanceInfo)
 						{
 							var dataUtil = new FMHCSyncDataUtility();
 							if(dataUtil.IsinstalledFMAdvance)

@@ -719,13 +719,12 @@ namespace Welbetor.FM.FMHCSyncTool.UI.ViewComponent
                     // 完全な出力ファイルパスが決定し、ファイルが存在し、
                     // <DoOverWrite>がまだtrueでなければ、このメソッドを実行する
                     bool isOverWriteFlg = true;
-                    // Once the user has answered Yes, _doOverWrite stays true, yet
-                    // ExecuteConfirmOverWrite never sets it, so the prompt still appears for each
-                    // existing file.
+                    // Once the user has chosen Copy and Replace with "Do this Next Item",
+                    // _doOverWrite stays true and later existing files are overwritten unasked.
                     if ( ((File.Exists( exportFileName) == true) )
                         && (_doOverWrite == false)  )
                     {
-                        // No leaves this file unwritten; Cancel additionally sets _doSkip for the
+                        // Skip leaves this file unwritten; Cancel additionally sets _doSkip for the
                         // remaining rows.
                         isOverWriteFlg = ExecuteConfirmOverWrite(exportFileName, ref _doOverWrite, ref _doSkip);
                     }
@@ -792,20 +791,18 @@ namespace Welbetor.FM.FMHCSyncTool.UI.ViewComponent
         {
             bool doOverWriteFlg = false;
 
-            // The resource message is appended straight after the bare file name, so it must read
-            // correctly following that name.
-            String confirmMessage = Path.GetFileName(_fileName) + UIProp.Resources.Msg_ConfirmOverwriteFile;
-
-            MessageBoxResult confirmResult = MessageBox.Show(confirmMessage, UIProp.Resources.AppTitle,
-                                                                          MessageBoxButton.YesNoCancel,
-                                                                          MessageBoxImage.Question);
-            // Only Yes returns true. No returns false alone; Cancel returns false and sets
-            // _doSkip.
-            if (confirmResult == MessageBoxResult.Yes)
+            // The copy-and-replace dialog asks the question for the bare file name.
+            DlgCopyReplaceFileViewModel confirmViewModel = new DlgCopyReplaceFileViewModel(Path.GetFileName(_fileName));
+            m_windowMethod.ShowOverWriteFileDlg(confirmViewModel);
+            DlgCopyAndReplaceResult confirmResult = confirmViewModel.UserSelectedResult;
+            // Only Copy returns true, and with "Do this Next Item" it sets _doOverWrite. Skip
+            // returns false alone; Cancel returns false and sets _doSkip.
+            if (confirmResult == DlgCopyAndReplaceResult.Copy)
             {
                 doOverWriteFlg = true;
+                _doOverWrite = confirmViewModel.DoSameFuncChecked;
             }
-            else if (confirmResult == MessageBoxResult.Cancel)
+            else if (confirmResult == DlgCopyAndReplaceResult.Cancel)
             {
                 _doSkip = true;
             }
