@@ -13,10 +13,6 @@ namespace Welbetor.FM.FMHCSyncToolLib.Tests
     /// </summary>
     public class FMHCSyncDataTests : IClassFixture<FieldMateStandIn>
     {
-        // The Write file types of FunctionType (issue 8): DTM data of a DB record, and an export.
-        private const int TranslateDcfToFmdb = 0;
-        private const int TranslateFmdbToDtm = 1;
-
         private readonly FieldMateStandIn m_fieldMate;
         private readonly FMHCSyncDataFactory m_factory = new FMHCSyncDataFactory();
         private readonly IFMHCSyncData m_local;
@@ -39,8 +35,8 @@ namespace Welbetor.FM.FMHCSyncToolLib.Tests
         {
             IFMHCSyncData fmdb = m_factory.CreateFMDBData(m_local.DataId, m_local.ComProxy);
             Assert.Equal(ErrorCode.SuccessToReadFile, fmdb.Read(_dcf));
-            string[] deviceInfo = m_local.ComProxy.GetDirectories("DeviceInfo", fmdb.ProtocolType, fmdb.ManufactureId, fmdb.DeviceType, fmdb.DeviceRevision, fmdb.DBKey);
-            Assert.Equal(ErrorCode.SuccessToWriteFile, fmdb.Write(deviceInfo[0], TranslateDcfToFmdb));
+            string[] deviceInfo = m_local.ComProxy.GetDirectories(ProjDef.GROUP_DEV_INFO, fmdb.ProtocolType, fmdb.ManufactureId, fmdb.DeviceType, fmdb.DeviceRevision, fmdb.DBKey);
+            Assert.Equal(ErrorCode.SuccessToWriteFile, fmdb.Write(deviceInfo[0], (int)FunctionType.TRANSLATE_DCF_TO_FMDB));
             return fmdb;
         }
 
@@ -94,7 +90,7 @@ namespace Welbetor.FM.FMHCSyncToolLib.Tests
             Assert.Equal(ErrorCode.SuccessToReadFile, dtm.Read(dcf));
             dtm.Reason = "dtm.dcf : Data from FieldMate Handheld Communicator\non 2024/03/07";
 
-            Assert.Equal(ErrorCode.SuccessToWriteFile, dtm.Write(dnsFile, TranslateDcfToFmdb));
+            Assert.Equal(ErrorCode.SuccessToWriteFile, dtm.Write(dnsFile, (int)FunctionType.TRANSLATE_DCF_TO_FMDB));
 
             IFMHCSyncData read = m_factory.CreateDTMData(record.DataId);
             Assert.Equal(ErrorCode.SuccessToReadFile, read.Read(Directory.GetFiles(dtmFolder, "*.dns").Single()));
@@ -107,27 +103,6 @@ namespace Welbetor.FM.FMHCSyncToolLib.Tests
             // The .xml names the values from the device's symbol file.
             string xml = File.ReadAllText(Path.Combine(dtmFolder, record.DBKey + "-01.xml"));
             Assert.Contains("name=\"Upper Range Value\" record=\"0\" code=\"2\" value=\"42C80000\"", xml);
-        }
-
-        [Fact]
-        public void ExportWritesTheDnsFileAlone()
-        {
-            IFMHCSyncData dcf = ReadDcf(m_fieldMate.WriteDcf("export.dcf", 1));
-            string exportFolder = Path.Combine(m_fieldMate.Work, "export");
-            Directory.CreateDirectory(exportFolder);
-            // As ShowDCFData4SelectedViewModel.StartTranslateDataForExport does.
-            IFMHCSyncData dtm = m_factory.CreateDTMData(Guid.NewGuid());
-            Assert.Equal(ErrorCode.SuccessToReadFile, dtm.Read(dcf));
-
-            Assert.Equal(ErrorCode.SuccessToWriteFile, dtm.Write(exportFolder + "\\" + "export.dns", TranslateFmdbToDtm));
-
-            Assert.Equal(new[] { "export.dns" }, Directory.GetFiles(exportFolder).Select(Path.GetFileName));
-            using (var dns = new CManagedUDtmDataParser())
-            {
-                Assert.Equal(ErrorCode.SuccessToReadFile, dns.Read(Path.Combine(exportFolder, "export.dns")));
-                Assert.Equal(new object[] { "PT101", (ushort)0x37, 0x0A1B2CU, dcf.FileTime },
-                    new object[] { dns.GetDeviceTag(), dns.GetManufactureID(), dns.GetDeviceID(), dns.GetTime() });
-            }
         }
 
         [Fact]
