@@ -2,6 +2,7 @@ using System;
 using System.IO;
 using System.Linq;
 using Welbetor.FM.FMHCSyncTool.Component.Comm;
+using Welbetor.FM.FMHCSyncToolLib.Tests;
 using Xunit;
 
 namespace Welbetor.FM.FMHCSyncTool.Component.Tests

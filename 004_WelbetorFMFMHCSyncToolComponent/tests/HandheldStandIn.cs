@@ -2,6 +2,8 @@ using System;
 using System.Diagnostics;
 using System.IO;
 using System.Linq;
+using Welbetor.FM.FMHCSyncToolLib.Tests;
+using Xunit;
 
 namespace Welbetor.FM.FMHCSyncTool.Component.Tests
 {
@@ -54,5 +56,10 @@ namespace Welbetor.FM.FMHCSyncTool.Component.Tests
                 Directory.Delete(Folder, true);
             }
         }
+    }
+
+    [CollectionDefinition("FMHCSyncTool")]
+    public class FMHCSyncToolCollection : ICollectionFixture<FieldMateStandIn>
+    {
     }
 }

@@ -20,6 +20,8 @@ namespace Welbetor.FM.FMHCSyncToolLib.Tests
         public FMHCSyncDataTests(FieldMateStandIn _fieldMate)
         {
             m_fieldMate = _fieldMate;
+            // The day's log goes to the stand-in's temporary folder.
+            FMHCSyncToolLogger.GetInstance(Path.Combine(m_fieldMate.Folder, "log"), "tester");
             m_local = m_factory.CreateLocalData(Guid.NewGuid(), new CommunicatorProxyFactory().CreateLocalCommunicatorProxy());
         }
 
@@ -43,7 +45,7 @@ namespace Welbetor.FM.FMHCSyncToolLib.Tests
         [Fact]
         public void DcfFileIsRead()
         {
-            string fileName = m_fieldMate.WriteDcf("read.dcf", 1);
+            string fileName = FieldMateStandIn.WriteDcf(Path.Combine(m_fieldMate.Work, "read.dcf"), true);
 
             IFMHCSyncData dcf = ReadDcf(fileName);
 
@@ -52,7 +54,7 @@ namespace Welbetor.FM.FMHCSyncToolLib.Tests
             Assert.Equal(new object[] { "HART", (ushort)0x37, (ushort)0x51, (ushort)1, 0x0A1B2CUL, "PT101", (ushort)5, "PRESSURE", "BOILER FEED", "0101.fm6", 1 },
                 new object[] { dcf.ProtocolType, dcf.ManufactureId, dcf.DeviceType, dcf.DeviceRevision, dcf.DeviceID, dcf.DeviceTag, dcf.HARTProtocolRev,
                                dcf.HARTDescriptor, dcf.HARTMessage, dcf.DDFileName, dcf.DataAttribute });
-            Assert.Equal(m_fieldMate.Time.Ticks, dcf.FileTime);
+            Assert.Equal(FieldMateStandIn.Time.Ticks, dcf.FileTime);
             // The wrappers count the native vector as (end - begin) >> 2.
             Assert.Equal(3, dcf.GetDataCount());
         }
@@ -60,7 +62,7 @@ namespace Welbetor.FM.FMHCSyncToolLib.Tests
         [Fact]
         public void NewDbRecordIsMadeFromDcfAndReadBack()
         {
-            IFMHCSyncData dcf = ReadDcf(m_fieldMate.WriteDcf("record.dcf", 1));
+            IFMHCSyncData dcf = ReadDcf(FieldMateStandIn.WriteDcf(Path.Combine(m_fieldMate.Work, "record.dcf"), true));
 
             IFMHCSyncData record = CreateRecord(dcf);
 
@@ -81,7 +83,7 @@ namespace Welbetor.FM.FMHCSyncToolLib.Tests
         [Fact]
         public void DtmDataIsWrittenAndReadBack()
         {
-            IFMHCSyncData dcf = ReadDcf(m_fieldMate.WriteDcf("dtm.dcf", 1));
+            IFMHCSyncData dcf = ReadDcf(FieldMateStandIn.WriteDcf(Path.Combine(m_fieldMate.Work, "dtm.dcf"), true));
             IFMHCSyncData record = CreateRecord(dcf);
             string dtmFolder = record.ComProxy.GetDirectories("DTM", record.ProtocolType, record.ManufactureId, record.DeviceType, record.DeviceRevision, record.DBKey)[0];
             // Named and written as ShowDCFData4SelectedViewModel.MakeNextDTMFileName and TranslateDTMData do.
@@ -121,7 +123,7 @@ namespace Welbetor.FM.FMHCSyncToolLib.Tests
             string garbage = Path.Combine(m_fieldMate.Work, "garbage.dcf");
             File.WriteAllText(garbage, "not a DCF file");
             string truncated = Path.Combine(m_fieldMate.Work, "truncated.dcf");
-            byte[] whole = File.ReadAllBytes(m_fieldMate.WriteDcf("whole.dcf", 1));
+            byte[] whole = File.ReadAllBytes(FieldMateStandIn.WriteDcf(Path.Combine(m_fieldMate.Work, "whole.dcf"), true));
             File.WriteAllBytes(truncated, whole.Take(whole.Length - 2).ToArray());
 
             Assert.Equal(ErrorCode.FailToReadFile, m_factory.CreateDCFData(Guid.NewGuid()).Read(Path.Combine(m_fieldMate.Work, "missing.dcf")));
@@ -136,7 +138,7 @@ namespace Welbetor.FM.FMHCSyncToolLib.Tests
         [Fact]
         public void DtmDataOfDeviceWithoutSymbolFileIsRefused()
         {
-            IFMHCSyncData dcf = ReadDcf(m_fieldMate.WriteDcf("nosymbol.dcf", 9));
+            IFMHCSyncData dcf = ReadDcf(FieldMateStandIn.WriteDcf(Path.Combine(m_fieldMate.Work, "nosymbol.dcf"), true, 9));
 
             Assert.Equal(ErrorCode.NoSymbolFile, m_factory.CreateDTMData(Guid.NewGuid()).Read(dcf));
         }

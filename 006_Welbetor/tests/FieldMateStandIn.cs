@@ -1,59 +1,76 @@
 using System;
+using System.Collections.Generic;
 using System.IO;
-using Welbetor.FM.FMHCSyncTool.Component;
 
 namespace Welbetor.FM.FMHCSyncToolLib.Tests
 {
     /// <summary>
-    /// A copy of the FieldMate stand-in (stubs/FieldMate) named by FIELDMATE_HOME, the day's log in a
-    /// temporary folder, and DCF files written by the project's DCF writer. FieldMate's settings
-    /// are read once per process (FMInfo), so every test shares this one.
+    /// A copy of the FieldMate stand-in (stubs/FieldMate) named by FIELDMATE_HOME, and DCF files
+    /// written by the project's DCF writer. FieldMate's settings are read once per process (FMInfo),
+    /// so the tests of a project share one. 004's tests compile this file too.
     /// </summary>
     public sealed class FieldMateStandIn : IDisposable
     {
+        public static readonly string Repo = FindRepo();
+        public static readonly DateTime Time = new DateTime(2024, 3, 7, 9, 5, 0, DateTimeKind.Utc);
         public readonly string Folder = Path.Combine(Path.GetTempPath(), "fieldmate-" + Guid.NewGuid().ToString("N"));
-        public readonly DateTime Time = new DateTime(2024, 3, 7, 9, 5, 0, DateTimeKind.Utc);
 
         public string Home { get { return Path.Combine(Folder, "FieldMate"); } }
         public string Work { get { return Path.Combine(Folder, "work"); } }
 
         public FieldMateStandIn()
         {
-            CopyFolder(Path.Combine(FindRepo(), "stubs", "FieldMate"), Home);
+            CopyFolder(Path.Combine(Repo, "stubs", "FieldMate"), Home);
             Directory.CreateDirectory(Work);
             Environment.SetEnvironmentVariable("FIELDMATE_HOME", Home);
-            FMHCSyncToolLogger.GetInstance(Path.Combine(Folder, "log"), "tester");
         }
 
-        /// <summary>A DCF file of the stand-in's pressure transmitter (0x37, 0x51, revision _deviceRevision).</summary>
-        public string WriteDcf(string _name, ushort _deviceRevision)
+        /// <summary>Empties the DB folder, so that a test sees only the records it registers.</summary>
+        public void ClearDB()
         {
-            string fileName = Path.Combine(Work, _name);
+            foreach (string folder in Directory.GetDirectories(Path.Combine(Home, "DB")))
+            {
+                Directory.Delete(folder, true);
+            }
+        }
+
+        /// <summary>
+        /// The DCF file of a HART pressure transmitter (PT101, of revision _pressureRevision) or flow
+        /// transmitter (FT201, revision 2) of the stand-in's lists; returns _fileName.
+        /// </summary>
+        public static string WriteDcf(string _fileName, bool _pressure, ushort _pressureRevision = 1)
+        {
             using (var dcf = new CManagedDCFDataParser())
             {
                 dcf.SetFileVersion(1);
                 dcf.SetProtocolType("HART");
                 dcf.SetManufactureID(0x37);
-                dcf.SetDeviceType(0x51);
-                dcf.SetDeviceRevision(_deviceRevision);
-                dcf.SetHARTProtocolRev(5);
-                dcf.SetDeviceID(0x0A1B2C);
-                dcf.SetDeviceTag("PT101");
-                dcf.SetHARTDescriptor("PRESSURE");
-                dcf.SetHARTMessage("BOILER FEED");
+                dcf.SetDeviceType((ushort)(_pressure ? 0x51 : 0xE152));
+                dcf.SetDeviceRevision(_pressure ? _pressureRevision : (ushort)2);
+                dcf.SetHARTProtocolRev((ushort)(_pressure ? 5 : 7));
+                dcf.SetDeviceID(_pressure ? 0x0A1B2CU : 0x00BEEFU);
+                dcf.SetDeviceTag(_pressure ? "PT101" : "FT201");
+                dcf.SetHARTDescriptor(_pressure ? "PRESSURE" : "FLOW");
+                dcf.SetHARTMessage(_pressure ? "BOILER FEED" : "LINE 2");
                 dcf.SetTime(Time.Ticks);
-                dcf.SetAttribute(1);
-                dcf.SetDDFileName("0101.fm6");
-                foreach (var value in new[] { new CManagedDCFDataValue(0, 1, new byte[] { 0x0C }), new CManagedDCFDataValue(0, 2, new byte[] { 0x42, 0xC8, 0, 0 }),
-                                              new CManagedDCFDataValue(1, 1, new byte[] { 0x3F, 0x80, 0, 0 }) })
+                dcf.SetAttribute(_pressure ? 1 : 0);
+                dcf.SetDDFileName(_pressure ? "0101.fm6" : "0201.fm8");
+                var values = new List<CManagedDCFDataValue> { new CManagedDCFDataValue(0, 1, new byte[] { 0x0C }), new CManagedDCFDataValue(0, 2, new byte[] { 0x42, 0xC8, 0, 0 }) };
+                if (_pressure)
+                {
+                    values.Add(new CManagedDCFDataValue(1, 1, new byte[] { 0x3F, 0x80, 0, 0 }));
+                }
+                foreach (var value in values)
                 {
                     dcf.SetData(new[] { value });
                     value.Dispose();
                 }
-                if (dcf.Write(fileName) != ErrorCode.SuccessToWriteFile)
-                    throw new IOException("DCF not written: " + fileName);
+                if (dcf.Write(_fileName) != ErrorCode.SuccessToWriteFile)
+                {
+                    throw new IOException("DCF not written: " + _fileName);
+                }
             }
-            return fileName;
+            return _fileName;
         }
 
         public void Dispose()
@@ -66,16 +83,22 @@ namespace Welbetor.FM.FMHCSyncToolLib.Tests
         {
             Directory.CreateDirectory(_target);
             foreach (string file in Directory.GetFiles(_source))
+            {
                 File.Copy(file, Path.Combine(_target, Path.GetFileName(file)));
+            }
             foreach (string folder in Directory.GetDirectories(_source))
+            {
                 CopyFolder(folder, Path.Combine(_target, Path.GetFileName(folder)));
+            }
         }
 
         private static string FindRepo()
         {
             var dir = new DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory);
             while (!Directory.Exists(Path.Combine(dir.FullName, "stubs", "FieldMate")))
+            {
                 dir = dir.Parent;
+            }
             return dir.FullName;
         }
     }
