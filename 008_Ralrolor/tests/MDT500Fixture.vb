@@ -5,7 +5,7 @@ Imports Xunit
 ''' <summary>
 ''' Starts the MDT500 stand-in (stubs/MDT500/start.sh) on its own serial cable, opens the port with
 ''' a Communicator and finds the device once; stops all of it at the end. The test process has
-''' stubs/serial/libptyshim.so preloaded (see Ralrolor.Tests.vbproj).
+''' stubs/serial/libptyshim.so preloaded (the README's test command sets LD_PRELOAD).
 ''' </summary>
 Public Class MDT500Fixture
     Implements IDisposable
