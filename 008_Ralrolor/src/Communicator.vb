@@ -1379,7 +1379,12 @@ Public Class Communicator
 
             ' A WinCE handheld answers as a user-interface module: it is the whole device.
             If countOuter > 0 AndAlso cmd.Info_MainSummary.Rsp_ModuleClass = CModule.EModuleClass.CONTROL_USER_INTERFACE Then
-                _Devices = New CDevice() {New WinCEDevice(Me)}
+                Dim handheld As New WinCEDevice(Me)
+                ' Filled as RefreshCachedData fills a CDevice, so SelectDevices can match them.
+                handheld._StackSN = cmd.Info_MainSummary.Rsp_StackSN
+                handheld._ProductName = handheld.ProductName
+                handheld._Name = handheld.Name
+                _Devices = New CDevice() {handheld}
                 _WorkerThreadAbortFlag = False
                 _WorkerThreadStatus = EWorkerThreadStatus.COMPLETED_SUCCESSFULLY
                 _WorkerThreadLastMessage = "Complete"

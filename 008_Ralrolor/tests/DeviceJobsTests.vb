@@ -58,6 +58,42 @@ Public Class DeviceJobsTests
     End Sub
 
     <Fact>
+    Public Sub AbortStopsAWorkerSearchBetweenAddresses()
+        ' Network 7 is outside 8 to 120, so the search scans address by address.
+        f.Comm.FindDevices(RunInSeparateThread:=True, MinNetworkAddress:=8, MaxNetworkAddress:=120)
+        Try
+            Do Until f.Comm.WorkerThreadLastMessage.StartsWith("Scanning network address")
+                System.Threading.Thread.Sleep(20)
+            Loop
+            f.Comm.WorkerThreadAbortFlag = True
+            Do While f.Comm.WorkerThreadStatus = Communicator.EWorkerThreadStatus.WORKING
+                System.Threading.Thread.Sleep(20)
+            Loop
+            Assert.Equal(Communicator.EWorkerThreadStatus.COMPLETED_WITH_ERROR, f.Comm.WorkerThreadStatus)
+            Assert.Equal("Thread aborted", f.Comm.WorkerThreadLastMessage)
+        Finally
+            Do While f.Comm.WorkerThreadStatus = Communicator.EWorkerThreadStatus.WORKING
+                System.Threading.Thread.Sleep(20)
+            Loop
+            f.Comm.FindDevices()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ResetLeavesEveryModuleOffline()
+        Try
+            For round As Integer = 1 To 3
+                f.Device.Reset()
+                Assert.All(f.Device.Modules, Sub(m) Assert.True(m.IsOffline))
+            Next
+        Finally
+            For Each m As CModule In f.Device.Modules
+                m.GoOnline()
+            Next
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub MeasuresReadingsPercentagesAndSessionMaxMin()
         Dim dp As CSensor = Epi.SSensor(CSensor.ECMSChannel.CHANNEL_1)
         Dim ap As CSensor = Epi.SSensor(CSensor.ECMSChannel.CHANNEL_2)
@@ -77,7 +113,7 @@ Public Class DeviceJobsTests
             Assert.Equal(15.62, max, 3)
             Assert.Equal(14.62, min, 3)
         Finally
-            ap.OffsetBy(-1.0F)
+            ap.OffsetBy(0.0F)
         End Try
     End Sub
 

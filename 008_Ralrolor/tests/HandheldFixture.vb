@@ -15,6 +15,7 @@ Public Class HandheldFixture
     Public ReadOnly Comm As New Communicator
     Public ReadOnly Device As WinCEDevice
     Private ReadOnly standIn As Process
+    Private ReadOnly standInLog As New Concurrent.BlockingCollection(Of String)
 
     Public Sub New()
         Dim repo As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
@@ -25,7 +26,10 @@ Public Class HandheldFixture
         Dim start As New ProcessStartInfo("bash", """" & Path.Combine(repo.FullName, "stubs", "Handheld", "start.sh") & """ """ & Folder & """")
         start.UseShellExecute = False
         start.RedirectStandardOutput = True
+        start.RedirectStandardError = True
         standIn = Process.Start(start)
+        AddHandler standIn.ErrorDataReceived, Sub(s, e) If e.Data IsNot Nothing Then standInLog.Add(e.Data)
+        standIn.BeginErrorReadLine()
         Try
             Dim line As String = standIn.StandardOutput.ReadLine()
             If line Is Nothing OrElse Not line.StartsWith("ready") Then Throw New InvalidOperationException("Handheld stand-in did not start")
@@ -43,6 +47,15 @@ Public Class HandheldFixture
     ''' <summary>The served folder's path for a handheld path such as "\a\b.txt".</summary>
     Public Function Local(ByVal devicePath As String) As String
         Return Path.Combine(Folder, devicePath.TrimStart("\"c).Replace("\"c, Path.DirectorySeparatorChar))
+    End Function
+
+    ''' <summary>Waits up to 5 s for the stand-in to write this line to its standard error.</summary>
+    Public Function StandInLogged(ByVal line As String) As Boolean
+        Dim logged As String = Nothing
+        Do While standInLog.TryTake(logged, 5000)
+            If logged = line Then Return True
+        Loop
+        Return False
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose

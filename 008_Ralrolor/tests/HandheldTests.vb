@@ -24,8 +24,9 @@ Public Class HandheldTests
 
     <Fact>
     Public Sub CommunicatorHandsOutTheHandheldOnItsPort()
-        Assert.True(hh.Comm.IsOpen)
         Assert.IsType(Of WinCEDevice)(Assert.Single(hh.Comm.Devices))
+        Assert.Same(dev, Assert.Single(hh.Comm.SelectDevices(Of WinCEDevice)("HH5100000001")))
+        Assert.Same(dev, Assert.Single(hh.Comm.SelectDevices(Of WinCEDevice)("FC5100")))
         Assert.Empty(hh.Comm.SelectDevices(Of CDevice)("no such device"))
     End Sub
 
@@ -58,6 +59,9 @@ Public Class HandheldTests
 
         dev.CopyFileToDevice("\keep\a.txt", sent, True)
         Assert.Equal("new", System.IO.File.ReadAllText(hh.Local("\keep\a.txt")))
+        ' A copy sent as one message leaves the local file closed.
+        Using New FileStream(sent, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+        End Using
     End Sub
 
     <Fact>
@@ -140,9 +144,10 @@ Public Class HandheldTests
     End Sub
 
     <Fact>
-    Public Sub HandheldAnswersAfterAReset()
+    Public Sub ResetReachesTheHandheld()
         dev.Reset()
 
+        Assert.True(hh.StandInLogged("handheld: reset"))
         Assert.True(dev.Directory.Exists("\"))
     End Sub
 

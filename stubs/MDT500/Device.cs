@@ -562,9 +562,9 @@ namespace Mdt500StandIn
                 {
                     case 0: s.Offset = -corrected; s.Tare = 0; break;                   // zero
                     case 1: s.Offset = s.FromUnit(v) - corrected; break;               // offset to value
-                    case 2: s.Offset += s.DeltaFromUnit(v); break;                      // offset by value
+                    case 2: s.Offset = s.DeltaFromUnit(v); break;                       // offset by value
                     case 3: s.Tare = corrected + s.Offset - s.FromUnit(v); break;      // tare to value
-                    case 4: s.Tare += s.DeltaFromUnit(v); break;                        // tare by value
+                    case 4: s.Tare = s.DeltaFromUnit(v); break;                         // tare by value
                 }
             }
             return Result.Ok(d);

@@ -177,9 +177,9 @@ Friend NotInheritable Class PutFileCommand
                 Dim res As Integer = Me.m_file.Read(Me.Payload, 0, toFill)
                 ' Only the bytes actually read are subtracted.
                 Me.m_toSend -= res
-                ' On Last the file is closed and LastSent is set, so the next call returns
-                ' Nothing.
-                If position = Datapack.FragmentPosition.Last Then
+                ' On Last, or after a single NotFragmented message, the file is closed and
+                ' LastSent is set, so the next call returns Nothing.
+                If position = Datapack.FragmentPosition.Last OrElse position = Datapack.FragmentPosition.NotFragmented Then
                     Me.m_file.Close()
                     Me.m_file = Nothing
                     Me.LastSent = True
