@@ -107,6 +107,13 @@ namespace Welbetor.FM.FMHCSyncTool.Component.Tests
             {
                 Assert.True(File.Exists(Path.ChangeExtension(dnsFile, extension)), extension);
             }
+            IFMHCSyncData read = m_factory.CreateDTMData(record.DataId);
+            Assert.Equal(FunctionErrorCode.READ_SUCCESS, read.Read(dnsFile));
+            // DataSelectingDCFViewModel.CheckTranslatedData marks a DCF registered by its FileTime.
+            Assert.Equal(new object[] { "registered by a test", "HART Device DTM (stand-in)", 0x0A1B2CUL, dcf.FileTime, 3 },
+                new object[] { read.Reason, read.DTMName, read.DeviceID, read.FileTime, read.GetDataCount() });
+            // The .xml names the values from the device's symbol file.
+            Assert.Contains("name=\"Upper Range Value\" record=\"0\" code=\"2\" value=\"42C80000\"", File.ReadAllText(Path.ChangeExtension(dnsFile, ".xml")));
             string[] log = DaysLog();
             Assert.Contains(log, l => l.StartsWith("CREATEDBINFO\t") && l.Contains("\t" + record.DBKey + "\tPT101\t"));
             Assert.Contains(log, l => l.StartsWith("DCFTOFMDBINFO\t") && l.Contains("\tPT101\t") && l.Contains("\t" + record.DBKey + "\t"));
@@ -116,13 +123,17 @@ namespace Welbetor.FM.FMHCSyncTool.Component.Tests
         public void RecordsLoadWithTheirDtmDataAndAnExistingOneTakesMore()
         {
             IFMHCSyncData flow = NewRecord(ReadDcf(false));
-            IFMHCSyncData pressure = NewRecord(ReadDcf(true));
-            WriteDtmData(pressure, ReadDcf(true));
+            IFMHCSyncData pressureDcf = ReadDcf(true);
+            IFMHCSyncData pressure = NewRecord(pressureDcf);
+            WriteDtmData(pressure, pressureDcf);
 
             LoadRecords();
 
             Assert.Equal(new[] { "FT201", "PT101" }, m_local.GetDataChildren().Select(r => r.DeviceTag).OrderBy(t => t));
             IFMHCSyncData existing = m_local.GetDataChildren().Single(r => r.DBKey == pressure.DBKey);
+            // ShowDCFData4SelectedViewModel finds a DCF's record by this device ID.
+            string deviceId = new FMHCSyncDataUtility().MakeDeviceId(pressureDcf.HARTProtocolRev, pressureDcf.ManufactureId, pressureDcf.DeviceType, (uint)pressureDcf.DeviceID);
+            Assert.Equal(new object[] { Convert.ToUInt64(deviceId, 16), "PRESSURE", "BOILER FEED" }, new object[] { existing.DeviceID, existing.HARTDescriptor, existing.HARTMessage });
             Assert.Equal(FMHCSyncDataType.DTM_TYPE, existing.GetDataChildren().Single().DataType);
             Assert.Equal("HART Device DTM (stand-in)", existing.GetDataChildren()[0].DTMName);
             Assert.Equal(0, m_local.GetDataChildren().Single(r => r.DBKey == flow.DBKey).GetDataCount());

@@ -133,9 +133,7 @@ namespace Welbetor.FM.FMHCSyncTool.UI.ViewComponent
             {
                 // 作成理由
                 DateTime now = DateTime.Now;
-                // The format string has only {0} and {1}, so the time argument is ignored and only
-                // the date appears.
-                _data.Reason = string.Format("{0} : Data from FieldMate Handheld Communicator on {1}", FileName, now.ToShortDateString(), now.ToShortTimeString());
+                _data.Reason = string.Format("{0} : Data from FieldMate Handheld Communicator on {1} {2}", FileName, now.ToShortDateString(), now.ToShortTimeString());
                 // Setting Reason writes the same text back to the data item, so this line also
                 // keeps the two in step.
                 Reason = _data.Reason;

@@ -285,8 +285,7 @@ Namespace MSP
 
 #Region "Methods"
     ''' <summary>
-    ''' Pack only tests for equality with SET_RTCLOCK; these numeric values are not written into the
-    ''' message.
+    ''' Pack writes the operation as the message's Command2; SET_RTCLOCK also adds the date and time.
     ''' </summary>
     Enum EGetSetRTClockOperation
         GET_RTCLOCK = &H0

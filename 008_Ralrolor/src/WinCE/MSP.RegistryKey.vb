@@ -106,8 +106,8 @@ Friend NotInheritable Class RegistryKey
         If m_subkey Is Nothing Then
             fullPath = subkey
         Else
-            ' Path.Combine joins with a backslash, e.g. "Software" and "App" give "Software\App".
-            ' A subkey starting with "\" is rooted, so Path.Combine returns it alone instead of
+            ' DevicePath.Combine joins with a backslash, e.g. "Software" and "App" give "Software\App".
+            ' A subkey starting with "\" is rooted, so DevicePath.Combine returns it alone instead of
             ' appending it.
             fullPath = DevicePath.Combine(m_subkey, subkey)
         End If

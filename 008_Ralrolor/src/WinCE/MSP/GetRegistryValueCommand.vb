@@ -81,7 +81,7 @@ Friend Class GetRegistryValueCommand
         ' "Software\App" with name "Ver".
         Dim vn As String = DevicePath.GetFileName(valueName)
         If valueName <> vn Then
-            ' A Nothing key becomes empty only so Path.Combine can join the parts.
+            ' A Nothing key becomes empty only so DevicePath.Combine can join the parts.
             If key Is Nothing Then key = String.Empty
             key = DevicePath.Combine(key, DevicePath.GetDirectoryName(valueName))
             valueName = vn
