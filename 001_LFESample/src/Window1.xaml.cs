@@ -487,6 +487,8 @@ namespace LFE_Sample
 					System.Windows.MessageBox.Show(ex.Message.ToString(), "Error",
 						System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Hand);
 				}
+				// a calculator without a device, as before connecting
+				vflow = new FlowCalculator();
 
 				// enable editing of the coefficients                
 				textBox_dp.IsEnabled = true;
@@ -844,6 +846,20 @@ namespace LFE_Sample
 					textBox_coeff5.Text = "";
 				}
 			}
+
+			// show standard condition temp and pressure, as on connect
+			if (vflow.CustStdCondEnable == true)
+			{
+				comboBox_StdCond.SelectedIndex = 0;
+				f_stdpres = vflow.CustStdCondPress;
+				textBox_StdPres.Text = f_stdpres.ToString("0.#####E+0");
+				f_stdtemp = vflow.CustStdCondTemp;
+				textBox_StdTemp.Text = f_stdtemp.ToString("0.#####E+0");
+			}
+			else
+			{
+				comboBox_StdCond.SelectedIndex = 1;
+			}
 		}
 
 		// save a file
@@ -930,6 +946,8 @@ namespace LFE_Sample
 				{
 					vflow.CustStdCondEnable = false;
 				}
+				vflow.CustStdCondPress = f_stdpres;
+				vflow.CustStdCondTemp = f_stdtemp;
 
 				// Combo indices are cast straight to the enums, relying on the constructor's list
 				// order.
@@ -1409,26 +1427,31 @@ namespace LFE_Sample
 					{
 						textBox_coeff1.Text = vflow.ClsCoefficient1.ToString("0.#####E+0");
 					}
+					else { textBox_coeff1.Text = ""; }
 
 					if (vflow.ClsCoefficient2 != 0.0f)
 					{
 						textBox_coeff2.Text = vflow.ClsCoefficient2.ToString("0.#####E+0");
 					}
+					else { textBox_coeff2.Text = ""; }
 
 					if (vflow.ClsCoefficient3 != 0.0f) 
 					{
 						textBox_coeff3.Text = vflow.ClsCoefficient3.ToString("0.#####E+0");
 					}
+					else { textBox_coeff3.Text = ""; }
 
 					if (vflow.ClsCoefficient4 != 0.0f) 
 					{
 						textBox_coeff4.Text = vflow.ClsCoefficient4.ToString("0.#####E+0"); 
 					}
+					else { textBox_coeff4.Text = ""; }
 
 					if (vflow.ClsCoefficient5 != 0.0f)
 					{
 						textBox_coeff5.Text = vflow.ClsCoefficient5.ToString("0.#####E+0");
 					}
+					else { textBox_coeff5.Text = ""; }
 				}
 				// if universal
 				else
@@ -1437,26 +1460,31 @@ namespace LFE_Sample
 					{
 						textBox_coeff1.Text = vflow.UnvCoefficient1.ToString("0.#####E+0");
 					}
+					else { textBox_coeff1.Text = ""; }
 
 					if (vflow.UnvCoefficient2 != 0.0f)
 					{
 						textBox_coeff2.Text = vflow.UnvCoefficient2.ToString("0.#####E+0");
 					}
+					else { textBox_coeff2.Text = ""; }
 
 					if(vflow.UnvCoefficient3 != 0.0f)
 					{
 						textBox_coeff3.Text = vflow.UnvCoefficient3.ToString("0.#####E+0");
 					}
+					else { textBox_coeff3.Text = ""; }
 					
 					if(vflow.UnvCoefficient4 != 0.0f)
 					{
 						textBox_coeff4.Text = vflow.UnvCoefficient4.ToString("0.#####E+0");
 					}
+					else { textBox_coeff4.Text = ""; }
 					
 					if (vflow.UnvCoefficient5 != 0.0f)
 					{
 						textBox_coeff5.Text = vflow.UnvCoefficient5.ToString("0.#####E+0");
 					}
+					else { textBox_coeff5.Text = ""; }
 				}
 			}        
 		}

@@ -113,8 +113,10 @@ Public Class DeviceJobsTests
             Assert.Equal(15.62, max, 3)
             Assert.Equal(14.62, min, 3)
         Finally
+            ' Offsetting by 0 clears the offset, as MDT_Config's X buttons do.
             ap.OffsetBy(0.0F)
         End Try
+        Assert.Equal(14.62, ap.Measure(), 3)
     End Sub
 
     <Fact>

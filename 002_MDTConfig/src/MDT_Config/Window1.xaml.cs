@@ -31,8 +31,8 @@ namespace MDT_Config
         private CSensor temp_sensor = null;
 
         /// <summary>
-        /// Being static, this worker is shared by every Window1 instance and keeps its DoWork
-        /// handlers across connects.
+        /// The poll worker. Each connect starts a new one, so a worker that a disconnect cancelled
+        /// can finish its last pass while the next one polls the reopened port.
         /// </summary>
         private static BackgroundWorker _bw = new BackgroundWorker();
 
@@ -235,9 +235,7 @@ namespace MDT_Config
                         MessageBox.Show(ex.Message);
                     }
 
-                    // The handler is added each time a connection succeeds, and _bw is static. A
-                    // second connect in the same session therefore attaches ThreadGetMeasurements
-                    // again.
+                    _bw = new BackgroundWorker();
                     _bw.DoWork += new DoWorkEventHandler(ThreadGetMeasurements);
                     _bw.RunWorkerAsync();
                     // This flag is set only after RunWorkerAsync has been called. CancelAsync
@@ -274,9 +272,7 @@ namespace MDT_Config
                         MessageBox.Show(ex.Message);
                     }
 
-                    // b_connected is always false in this branch, so the worker is never cancelled
-                    // from here.
-                    if (b_connected == true)
+                    if (_bw.IsBusy)
                     {
                         _bw.CancelAsync();
                     }
@@ -310,10 +306,8 @@ namespace MDT_Config
                     MessageBox.Show(ex.Message);
                 }
 
-                // b_connected was cleared at the top of this handler, so this check is false on
-                // every disconnect. The poll loop keeps running until the window closes and sets
-                // _stopThreads.
-                if (b_connected == true)
+                // The poll loop ends at the top of its next pass.
+                if (_bw.IsBusy)
                 {
                     _bw.CancelAsync();
                 }
@@ -578,7 +572,7 @@ namespace MDT_Config
             // for that reading alone and the other two channels still update on the same pass.
             do
             {
-                if (_bw.CancellationPending)
+                if (((BackgroundWorker)sender).CancellationPending)
                 {
                     e.Cancel = true;
                     break;
