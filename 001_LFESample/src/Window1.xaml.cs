@@ -56,7 +56,7 @@ namespace LFE_Sample
 		private bool b_IndexStdEnable = false;
 		/// <summary>
 		/// Mirrors comboBox_StdCond (true for custom) and is the value sent to vflow.
-		/// b_IndexStdEnable only holds the flag read from the device on connect.
+		/// b_IndexStdEnable only holds the flag read from vflow on connect or load.
 		/// </summary>
 		private bool b_StdCondEnable = false;
 		/// <summary>
@@ -418,23 +418,7 @@ namespace LFE_Sample
 					}
 
 					// show standard condition temp and pressure
-					b_IndexStdEnable = vflow.CustStdCondEnable;
-					// Selecting index 0 enables the two standard-condition boxes. The device
-					// values are then written into them, and their TextChanged handlers send them
-					// back to vflow. Selecting index 1 instead makes the handler load 14.696 and
-					// 70.
-					if (b_IndexStdEnable == true)
-					{
-						comboBox_StdCond.SelectedIndex = 0;
-						f_stdpres = vflow.CustStdCondPress;
-						textBox_StdPres.Text = f_stdpres.ToString("0.#####E+0");
-						f_stdtemp = vflow.CustStdCondTemp;
-						textBox_StdTemp.Text = f_stdtemp.ToString("0.#####E+0");
-					}
-					else
-					{
-						comboBox_StdCond.SelectedIndex = 1;
-					}     
+					ShowStdCond();
 
 					try
 					{
@@ -848,7 +832,18 @@ namespace LFE_Sample
 			}
 
 			// show standard condition temp and pressure, as on connect
-			if (vflow.CustStdCondEnable == true)
+			ShowStdCond();
+		}
+
+		// show vflow's standard conditions in the window, on connect and after a load
+		private void ShowStdCond()
+		{
+			b_IndexStdEnable = vflow.CustStdCondEnable;
+			// Selecting index 0 enables the two standard-condition boxes. vflow's values
+			// are then written into them, and when connected their TextChanged handlers send
+			// them back to vflow. Selecting index 1 instead makes the handler load 14.696 and
+			// 70.
+			if (b_IndexStdEnable == true)
 			{
 				comboBox_StdCond.SelectedIndex = 0;
 				f_stdpres = vflow.CustStdCondPress;

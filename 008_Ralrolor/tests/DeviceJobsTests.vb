@@ -61,22 +61,22 @@ Public Class DeviceJobsTests
     Public Sub AbortStopsAWorkerSearchBetweenAddresses()
         ' Network 7 is outside 8 to 120, so the search scans address by address.
         f.Comm.FindDevices(RunInSeparateThread:=True, MinNetworkAddress:=8, MaxNetworkAddress:=120)
+        Dim status As Communicator.EWorkerThreadStatus, message As String
         Try
             Do Until f.Comm.WorkerThreadLastMessage.StartsWith("Scanning network address")
                 System.Threading.Thread.Sleep(20)
             Loop
             f.Comm.WorkerThreadAbortFlag = True
-            Do While f.Comm.WorkerThreadStatus = Communicator.EWorkerThreadStatus.WORKING
-                System.Threading.Thread.Sleep(20)
-            Loop
-            Assert.Equal(Communicator.EWorkerThreadStatus.COMPLETED_WITH_ERROR, f.Comm.WorkerThreadStatus)
-            Assert.Equal("Thread aborted", f.Comm.WorkerThreadLastMessage)
         Finally
             Do While f.Comm.WorkerThreadStatus = Communicator.EWorkerThreadStatus.WORKING
                 System.Threading.Thread.Sleep(20)
             Loop
+            status = f.Comm.WorkerThreadStatus
+            message = f.Comm.WorkerThreadLastMessage
             f.Comm.FindDevices()
         End Try
+        Assert.Equal(Communicator.EWorkerThreadStatus.COMPLETED_WITH_ERROR, status)
+        Assert.Equal("Thread aborted", message)
     End Sub
 
     <Fact>

@@ -21,8 +21,7 @@ Namespace Threading
         ''' <summary>Takes the lock; dispose the returned token to release it.</summary>
         Friend Function Lock() As LockToken
             Dim current As System.Threading.Thread = System.Threading.Thread.CurrentThread
-            System.Threading.Monitor.Enter(_gate)
-            Try
+            SyncLock _gate
                 If _owner Is current Then
                     _depth += 1
                     Return New LockToken(Me)
@@ -42,22 +41,17 @@ Namespace Threading
                 _owner = current
                 _depth = 1
                 Return New LockToken(Me)
-            Finally
-                System.Threading.Monitor.Exit(_gate)
-            End Try
+            End SyncLock
         End Function
 
         Friend Sub Unlock()
-            System.Threading.Monitor.Enter(_gate)
-            Try
+            SyncLock _gate
                 _depth -= 1
                 If _depth = 0 Then
                     _owner = Nothing
                     System.Threading.Monitor.PulseAll(_gate)
                 End If
-            Finally
-                System.Threading.Monitor.Exit(_gate)
-            End Try
+            End SyncLock
         End Sub
     End Class
 End Namespace
