@@ -32,19 +32,22 @@ Public Class HandheldTests
 
     <Fact>
     Public Sub FileCopiedToTheHandheldComesBackTheSame()
-        ' 600 bytes go out in three fragments each way.
-        Dim content(599) As Byte
-        Call New Random(6).NextBytes(content)
-        Dim sent As String = LocalTemp("sent.bin")
-        Dim back As String = LocalTemp("back.bin")
-        System.IO.File.WriteAllBytes(sent, content)
+        ' 600 bytes go out in three fragments each way; 253 bytes are marked unfragmented but
+        ' still take two messages.
         dev.Directory.CreateDirectory("\copy")
+        For Each size As Integer In {600, 253}
+            Dim content(size - 1) As Byte
+            Call New Random(size).NextBytes(content)
+            Dim sent As String = LocalTemp("sent.bin")
+            Dim back As String = LocalTemp("back.bin")
+            System.IO.File.WriteAllBytes(sent, content)
 
-        dev.CopyFileToDevice("\copy\data.bin", sent)
-        dev.CopyFileFromDevice(back, "\copy\data.bin")
+            dev.CopyFileToDevice("\copy\data.bin", sent, True)
+            dev.CopyFileFromDevice(back, "\copy\data.bin")
 
-        Assert.Equal(content, System.IO.File.ReadAllBytes(hh.Local("\copy\data.bin")))
-        Assert.Equal(content, System.IO.File.ReadAllBytes(back))
+            Assert.Equal(content, System.IO.File.ReadAllBytes(hh.Local("\copy\data.bin")))
+            Assert.Equal(content, System.IO.File.ReadAllBytes(back))
+        Next
     End Sub
 
     <Fact>

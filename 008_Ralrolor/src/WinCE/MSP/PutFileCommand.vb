@@ -177,9 +177,10 @@ Friend NotInheritable Class PutFileCommand
                 Dim res As Integer = Me.m_file.Read(Me.Payload, 0, toFill)
                 ' Only the bytes actually read are subtracted.
                 Me.m_toSend -= res
-                ' On Last, or after a single NotFragmented message, the file is closed and
-                ' LastSent is set, so the next call returns Nothing.
-                If position = Datapack.FragmentPosition.Last OrElse position = Datapack.FragmentPosition.NotFragmented Then
+                ' On Last, or once the whole file has been read, the file is closed and LastSent
+                ' is set, so the next call returns Nothing. A file of 252 to 255 bytes is marked
+                ' NotFragmented but still needs a Last message for its rest.
+                If position = Datapack.FragmentPosition.Last OrElse Me.m_toSend <= 0 Then
                     Me.m_file.Close()
                     Me.m_file = Nothing
                     Me.LastSent = True
