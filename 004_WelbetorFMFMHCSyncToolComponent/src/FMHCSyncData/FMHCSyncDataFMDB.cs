@@ -149,6 +149,11 @@ namespace Welbetor.FM.FMHCSyncTool.Component.FMHCSyncData
         {
             int retcode = ErrorCode.FailToWriteFile;
 
+            //既存のディレクトリを記録する
+            bool fmExisted = DirectoryExists("FM");
+            bool dtmExisted = DirectoryExists("DTM");
+            bool pmExisted = DirectoryExists("PM");
+
             //あらかじめ作ってあげる
             CreateDirectory("FM");
             CreateDirectory("DTM");
@@ -160,9 +165,9 @@ namespace Welbetor.FM.FMHCSyncTool.Component.FMHCSyncData
             if (retcode != ErrorCode.SuccessToWriteFile)
             {
                 //作ったディレクトリを削除する
-                DeleteDirectory("FM");
-                DeleteDirectory("DTM");
-                DeleteDirectory("PM");
+                if (!fmExisted) DeleteDirectory("FM");
+                if (!dtmExisted) DeleteDirectory("DTM");
+                if (!pmExisted) DeleteDirectory("PM");
 
                 //エラーログ作成
                 FMHCSyncToolLogger logger = FMHCSyncToolLogger.GetInstance();
@@ -173,6 +178,17 @@ namespace Welbetor.FM.FMHCSyncTool.Component.FMHCSyncData
              }
             return retcode;
 
+        }
+
+        /// <summary>
+        /// 指定のディレクトリが存在するか
+        /// </summary>
+        /// <param name="_path">確認するディレクトリ</param>
+        /// <returns>存在有無</returns>
+        private bool DirectoryExists(string _path)
+        {
+            string[] searchPath = m_localComProxy.GetDirectories(_path, ProtocolType, (int)ManufactureId, (int)DeviceType, (int)DeviceRevision, DBKey);
+            return System.IO.Directory.Exists(searchPath[0]);
         }
 
         /// <summary>
