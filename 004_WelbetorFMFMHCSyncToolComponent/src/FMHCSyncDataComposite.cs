@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using Welbetor.FM.FMHCSyncToolLib;
 using System.Collections.Concurrent;
+using System.Threading;
 
 namespace Welbetor.FM.FMHCSyncTool.Component
 {
@@ -31,7 +32,7 @@ namespace Welbetor.FM.FMHCSyncTool.Component
         public override int GetDataCount()
         {
             // On a new node this creates an empty list and returns 0.
-            m_childList = (m_childList == null) ? new List<IFMHCSyncData>() : m_childList;
+            if (m_childList == null) Interlocked.CompareExchange(ref m_childList, new List<IFMHCSyncData>(), null);
             return m_childList.Count;
         }
 
@@ -41,7 +42,7 @@ namespace Welbetor.FM.FMHCSyncTool.Component
         /// <returns></returns>
         public override List<IFMHCSyncData> GetDataChildren()
         {
-            m_childList = (m_childList == null) ? new List<IFMHCSyncData>() : m_childList;
+            if (m_childList == null) Interlocked.CompareExchange(ref m_childList, new List<IFMHCSyncData>(), null);
             // This returns the live list, not a copy. Changes made by the caller affect the node
             // and skip the lock.
             return m_childList;
@@ -54,7 +55,7 @@ namespace Welbetor.FM.FMHCSyncTool.Component
         /// <returns></returns>
         public override bool AddItem(IFMHCSyncData _data)
         {
-            m_childList = (m_childList == null) ? new List<IFMHCSyncData>() : m_childList;
+            if (m_childList == null) Interlocked.CompareExchange(ref m_childList, new List<IFMHCSyncData>(), null);
             // Only Add and Clear lock the list itself; counting, finding and enumerating take no
             // lock.
             lock(m_childList)
