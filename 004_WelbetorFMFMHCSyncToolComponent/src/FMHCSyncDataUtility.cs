@@ -250,13 +250,21 @@ namespace Welbetor.FM.FMHCSyncTool.Component
 	            // used.
 	            strArray = Directory.GetFiles(resPath, "*.bmp", SearchOption.TopDirectoryOnly);
 	        }
-	        else
+	        if (strArray == null || strArray.Length == 0)
 	        {
-	            // When the device folder is missing, the folder for ids 0 and 0 is used instead.
-	            // If no .bmp is found, indexing [0] throws.
-	            strArray = Directory.GetFiles(util.GetPictureFolderPath(_protocolType, 0, 0), "*.bmp", SearchOption.TopDirectoryOnly);
+	            // When the device folder is missing or holds no .bmp, the folder for ids 0 and 0 is
+	            // used instead. If no .bmp is found there either, an empty string is returned.
+	            string defPath = util.GetPictureFolderPath(_protocolType, 0, 0);
+	            if (Directory.Exists(defPath))
+	            {
+	                strArray = Directory.GetFiles(defPath, "*.bmp", SearchOption.TopDirectoryOnly);
+	            }
 	        }
 
+	        if (strArray == null || strArray.Length == 0)
+	        {
+	            return "";
+	        }
 	        return strArray[0];
 	    }
 

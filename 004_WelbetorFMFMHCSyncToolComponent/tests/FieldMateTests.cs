@@ -164,6 +164,22 @@ namespace Welbetor.FM.FMHCSyncTool.Component.Tests
         }
 
         [Fact]
+        public void DeviceWhosePictureFolderHoldsNoBitmapShowsTheDefaultPicture()
+        {
+            // As a DCF row of the flow transmitter, whose picture folder is there but empty.
+            string folder = Path.Combine(m_fieldMate.Home, "Picture", "HART", "0037", "E152");
+            Directory.CreateDirectory(folder);
+            try
+            {
+                Assert.Equal(Path.Combine(m_fieldMate.Home, "Picture", "HART", "0000", "0000", "Device.bmp"), new FMHCSyncDataUtility().GetPicturePath("HART", 0x37, 0xE152));
+            }
+            finally
+            {
+                Directory.Delete(folder);
+            }
+        }
+
+        [Fact]
         public void DcfThatFailsToReadIsLoggedAsAnError()
         {
             string missing = Path.Combine(m_fieldMate.Work, "missing.dcf");
