@@ -98,8 +98,8 @@ namespace Welbetor.FM.FMHCSyncTool.Component.Comm.Proxy
 
                 if (m_comm.IsOpen == true)
                 {
-                    // Without a device, the port is closed but m_comm is kept. A later Connect
-                    // then skips discovery and returns -1.
+                    // Without a device, only the port is closed here. The link is dropped below
+                    // in every case, so a later Connect starts from scratch.
                     if (m_hcDev == null)
                     {
                         m_comm.PortClose();
@@ -111,6 +111,8 @@ namespace Welbetor.FM.FMHCSyncTool.Component.Comm.Proxy
                         m_hcDev = null;
                     }
                 }
+                m_comm = null;
+                m_hcDev = null;
             }
             else
             {
