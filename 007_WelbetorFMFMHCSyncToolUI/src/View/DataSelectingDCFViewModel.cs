@@ -178,8 +178,8 @@ namespace Welbetor.FM.FMHCSyncTool.UI.View
 		{
 			if(m_cancelTokenSource != null)
 			{
-                // Cancels the update task only if it has not started; a running task does not
-                // check the token, so a transfer in progress carries on.
+                // Cancels the update task; a running task checks the token and stops before
+                // its next file copy.
                 m_cancelTokenSource.Cancel();
 			}
 			return;
@@ -662,6 +662,7 @@ namespace Welbetor.FM.FMHCSyncTool.UI.View
 		private void HCUpdateRequest(CommunicatorProxy _hcCom)
 		{
 			m_cancelTokenSource = new CancellationTokenSource();
+			var cancelToken = m_cancelTokenSource.Token;
 			IsConnecting = true;
 
 			// HARTCommonからの取得
@@ -674,7 +675,7 @@ namespace Welbetor.FM.FMHCSyncTool.UI.View
 					// transfer and goes straight to the continuation.
 					IsConnecting = _hcCom.IsConnected;
 
-					if(IsConnecting)
+					if(IsConnecting && !cancelToken.IsCancellationRequested)
 					{
 						Logger.WriteLog(LogType.Information, Logger.LogFileName, Logger.UserName, "Success to Connect");
 						
@@ -696,7 +697,8 @@ namespace Welbetor.FM.FMHCSyncTool.UI.View
 						return;
 					}
 				},
-				m_cancelTokenSource
+				null,
+				cancelToken
 				);
 
 			// The continuation runs after success, failure or an exception, so it always
@@ -744,6 +746,12 @@ namespace Welbetor.FM.FMHCSyncTool.UI.View
 				var util = new FMHCSyncDataUtility();
 				foreach(var file in fileList)
 				{
+					var cancelSource = m_cancelTokenSource;
+					if(cancelSource != null && cancelSource.IsCancellationRequested)
+					{
+						return;
+					}
+
 					// 不正なファイル名は対象外
 					if(util.HasInvalidFileName(System.IO.Path.GetFileName(file)))
 					{
