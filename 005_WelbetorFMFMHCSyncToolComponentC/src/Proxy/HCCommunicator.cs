@@ -34,7 +34,7 @@ namespace Welbetor.FM.FMHCSyncTool.Component.Comm.Proxy
         /// </summary>
         public Int32 Connect()
         {
-            var result = -1;
+            var result = CommunicationErrorCode.NONE;
 
             if (m_comm == null)
             {
@@ -70,13 +70,13 @@ namespace Welbetor.FM.FMHCSyncTool.Component.Comm.Proxy
 
                 if (m_hcDev != null)
                 {
-                    result = 0;
+                    result = CommunicationErrorCode.SUCCESS;
                 }
                 else
                 {
                     // On failure the link is closed and dropped, so a later Connect starts from
                     // scratch.
-                    result = 2;
+                    result = CommunicationErrorCode.COMMUNICATION_ERROR;
                     m_comm.PortClose();
                     m_comm = null;
                 }
@@ -91,7 +91,7 @@ namespace Welbetor.FM.FMHCSyncTool.Component.Comm.Proxy
         /// </summary>
         public Int32 DisConnect()
         {
-            var result = -1;
+            var result = CommunicationErrorCode.NONE;
 
             if (m_comm != null)
             {
@@ -116,7 +116,7 @@ namespace Welbetor.FM.FMHCSyncTool.Component.Comm.Proxy
             }
             else
             {
-                result = 0;
+                result = CommunicationErrorCode.SUCCESS;
             }
 
             return result;
@@ -139,21 +139,21 @@ namespace Welbetor.FM.FMHCSyncTool.Component.Comm.Proxy
         {
             if (m_hcDev == null)
             {
-                _errorCode = 2;
+                _errorCode = CommunicationErrorCode.COMMUNICATION_ERROR;
                 return new String[] { "" };
             }
 
             try
             {
                 var strArr = m_hcDev.Directory.GetDirectories(_requestPath, _wildcard, _searchOption);
-                _errorCode = 0;
+                _errorCode = CommunicationErrorCode.SUCCESS;
                 return strArr;
             }
             catch
             {
                 // Any listing error drops the link, so the caller must Connect again.
                 this.DisConnect();
-                _errorCode = 2;
+                _errorCode = CommunicationErrorCode.COMMUNICATION_ERROR;
                 return new String[] { "" };
             }
         }
@@ -168,20 +168,20 @@ namespace Welbetor.FM.FMHCSyncTool.Component.Comm.Proxy
 
             if (m_hcDev == null)
             {
-                _errorCode = 2;
+                _errorCode = CommunicationErrorCode.COMMUNICATION_ERROR;
                 return new String[] { "" };
             }
 
             try
             {
                 var strArr = m_hcDev.Directory.GetFiles(_requestPath, _wildcard, _searchOption);
-                _errorCode = 0;
+                _errorCode = CommunicationErrorCode.SUCCESS;
                 return strArr;
             }
             catch
             {
                 this.DisConnect();
-                _errorCode = 2;
+                _errorCode = CommunicationErrorCode.COMMUNICATION_ERROR;
                 return new String[] { "" };
             }
         }
@@ -190,7 +190,7 @@ namespace Welbetor.FM.FMHCSyncTool.Component.Comm.Proxy
         {
             if (m_hcDev == null)
             {
-                return 2;
+                return CommunicationErrorCode.COMMUNICATION_ERROR;
             }
 
             try
@@ -203,12 +203,12 @@ namespace Welbetor.FM.FMHCSyncTool.Component.Comm.Proxy
 
                 m_hcDev.CopyFileFromDevice(_localPath, _remotePath);
 
-                return 0;
+                return CommunicationErrorCode.SUCCESS;
             }
             catch
             {
                 this.DisConnect();
-                return 2;
+                return CommunicationErrorCode.COMMUNICATION_ERROR;
             }
         }
     }

@@ -73,12 +73,12 @@ namespace Welbetor.FM.FMHCSyncTool.Component.Comm.Proxy
 
         public int Connect()
         {
-            return 0;
+            return CommunicationErrorCode.SUCCESS;
         }
 
         public int DisConnect()
         {
-            return 0;
+            return CommunicationErrorCode.SUCCESS;
         }
 
         /// <summary>

@@ -21,7 +21,7 @@ namespace Welbetor.FM.FMHCSyncTool.Component.Comm.Request
 
             if (hcArgs != null)
             {
-                var result = -1;
+                var result = CommunicationErrorCode.NONE;
 
                 var outputPath = this.GetOutputPath(hcArgs.RemotePath);
 

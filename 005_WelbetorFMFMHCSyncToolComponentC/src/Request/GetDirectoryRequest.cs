@@ -21,7 +21,7 @@ namespace Welbetor.FM.FMHCSyncTool.Component.Comm.Request
 
             if (hcArgs != null)
             {
-                var result = -1;
+                var result = CommunicationErrorCode.NONE;
                 var strArr = _commLib.GetDirectories(
                     hcArgs.RemotePath,
                     hcArgs.WildCard,
@@ -43,7 +43,7 @@ namespace Welbetor.FM.FMHCSyncTool.Component.Comm.Request
         /// </summary>
         private void GetLocalPath(ICommunicator _commLib, LocalReqeustArg _args)
         {
-            var result = -1;
+            var result = CommunicationErrorCode.NONE;
             String[] strArr = null;
             switch (_args.RequestType)
             {

@@ -18,7 +18,7 @@ namespace Welbetor.FM.FMHCSyncTool.Component.Comm.Request
 
             if (hcArgs != null)
             {
-                int result = -1;
+                int result = CommunicationErrorCode.NONE;
                 string[] strArr = _commLib.GetFiles(
                     hcArgs.RemotePath,
                     hcArgs.WildCard,

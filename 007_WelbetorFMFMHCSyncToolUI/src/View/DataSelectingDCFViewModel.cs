@@ -634,7 +634,7 @@ namespace Welbetor.FM.FMHCSyncTool.UI.View
 			var retErrorCode = _hcCom.Connect();
 			// Only error code 2 is handled as a connection failure here; any other result falls
 			// through to the IsConnected check in the caller.
-			if(retErrorCode == 2)
+			if(retErrorCode == CommunicationErrorCode.COMMUNICATION_ERROR)
 			{
 				Logger.WriteLog(LogType.Failure, Logger.LogFileName, Logger.UserName, Logger.MSG_COMMUNICATIONERROR);
 				IsConnecting = false;
@@ -726,12 +726,12 @@ namespace Welbetor.FM.FMHCSyncTool.UI.View
 											String _wildcard)
 		{
 			// HCからのファイルリストを取得
-			var retErrorCode = -1;
+			var retErrorCode = CommunicationErrorCode.NONE;
 			var fileList = _comProxy.GetFiles(_dirName,
 												_wildcard,
 												System.IO.SearchOption.AllDirectories,
 												ref retErrorCode);
-			if(retErrorCode == 0)
+			if(retErrorCode == CommunicationErrorCode.SUCCESS)
 			{
 				// FMHCSyncToolのファイルパスの取得
 				var dirName = System.Environment.GetFolderPath(System.Environment.SpecialFolder.CommonApplicationData);
@@ -772,7 +772,7 @@ namespace Welbetor.FM.FMHCSyncTool.UI.View
 					// The first failed copy stops the whole loop and closes the window; files
 					// copied before it stay in the workspace and in the list.
 					retErrorCode = _comProxy.CopyFilesFromHC(file, fileName.ToString());
-					if(retErrorCode != 0)
+					if(retErrorCode != CommunicationErrorCode.SUCCESS)
 					{
 						Logger.WriteLog(LogType.Failure, Logger.LogFileName, Logger.UserName, String.Format("File Copy Failed={0}", file));
 						m_windowMethod.ShowMessage(Resources.Msg_NotConnect_Error, MessageBoxImage.Error);
