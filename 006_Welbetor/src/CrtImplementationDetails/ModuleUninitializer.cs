@@ -7,7 +7,7 @@ using System.Security;
 using System.Security.Permissions;
 using System.Threading;
 
-namespace b
+namespace CrtImplementationDetails
 {
   /// <summary>
   /// Keeps the handlers to run when the domain unloads or the process exits; both events share a
