@@ -149,15 +149,10 @@ namespace Welbetor.FM.FMHCSyncTool.Component.FMHCSyncData
         {
             int retcode = ErrorCode.FailToWriteFile;
 
-            //既存のディレクトリを記録する
-            bool fmExisted = DirectoryExists("FM");
-            bool dtmExisted = DirectoryExists("DTM");
-            bool pmExisted = DirectoryExists("PM");
-
             //あらかじめ作ってあげる
-            CreateDirectory("FM");
-            CreateDirectory("DTM");
-            CreateDirectory("PM");
+            bool fmCreated = CreateDirectory("FM");
+            bool dtmCreated = CreateDirectory("DTM");
+            bool pmCreated = CreateDirectory("PM");
 
             //ファイルの書込み
             retcode = m_parser.Write(_fileName);
@@ -165,9 +160,9 @@ namespace Welbetor.FM.FMHCSyncTool.Component.FMHCSyncData
             if (retcode != ErrorCode.SuccessToWriteFile)
             {
                 //作ったディレクトリを削除する
-                if (!fmExisted) DeleteDirectory("FM");
-                if (!dtmExisted) DeleteDirectory("DTM");
-                if (!pmExisted) DeleteDirectory("PM");
+                if (fmCreated) DeleteDirectory("FM");
+                if (dtmCreated) DeleteDirectory("DTM");
+                if (pmCreated) DeleteDirectory("PM");
 
                 //エラーログ作成
                 FMHCSyncToolLogger logger = FMHCSyncToolLogger.GetInstance();
@@ -181,28 +176,20 @@ namespace Welbetor.FM.FMHCSyncTool.Component.FMHCSyncData
         }
 
         /// <summary>
-        /// 指定のディレクトリが存在するか
-        /// </summary>
-        /// <param name="_path">確認するディレクトリ</param>
-        /// <returns>存在有無</returns>
-        private bool DirectoryExists(string _path)
-        {
-            string[] searchPath = m_localComProxy.GetDirectories(_path, ProtocolType, (int)ManufactureId, (int)DeviceType, (int)DeviceRevision, DBKey);
-            return System.IO.Directory.Exists(searchPath[0]);
-        }
-
-        /// <summary>
         /// 指定のドライブ以下にディレクトリを作成
         /// </summary>
         /// <param name="_createPath">作成するディレクトリ</param>
-        private void CreateDirectory(string _createPath)
+        /// <returns>新たに作成したか</returns>
+        private bool CreateDirectory(string _createPath)
         {
             // Only the first path that GetDirectories returns is used.
             string[] searchPath = m_localComProxy.GetDirectories(_createPath, ProtocolType,(int)ManufactureId, (int)DeviceType, (int)DeviceRevision, DBKey);
             if (!System.IO.Directory.Exists(searchPath[0]))
             {
                 System.IO.Directory.CreateDirectory(searchPath[0]);
+                return true;
             }
+            return false;
         }
 
         /// <summary>

@@ -98,19 +98,10 @@ namespace Welbetor.FM.FMHCSyncTool.Component.Comm.Proxy
 
                 if (m_comm.IsOpen == true)
                 {
-                    // Without a device, only the port is closed here. The link is dropped below
-                    // in every case, so a later Connect starts from scratch.
-                    if (m_hcDev == null)
-                    {
-                        m_comm.PortClose();
-                    }
-                    else
-                    {
-                        m_comm.PortClose();
-                        m_comm = null;
-                        m_hcDev = null;
-                    }
+                    m_comm.PortClose();
                 }
+                // The link is dropped even when the port closed on its own, so a later Connect
+                // starts from scratch.
                 m_comm = null;
                 m_hcDev = null;
             }

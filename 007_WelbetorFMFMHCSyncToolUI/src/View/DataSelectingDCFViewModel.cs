@@ -687,7 +687,7 @@ namespace Welbetor.FM.FMHCSyncTool.UI.View
 						// Old handheld entries are cleared before fetching, so a partial transfer
 						// leaves only the files copied so far.
 						hcData.RemoveItems();
-						GetHCData(_hcCom, "\\Storage Card\\HHH\\MPT\\XTR\\Library", "*.dcf");
+						GetHCData(_hcCom, "\\Storage Card\\HHH\\MPT\\XTR\\Library", "*.dcf", cancelToken);
 						return;
 					}
 					else
@@ -721,9 +721,11 @@ namespace Welbetor.FM.FMHCSyncTool.UI.View
 		/// <param name="_comProxy">HARTCommonの起動によるコネクションベースオブジェクト</param>
 		/// <param name="_dirName">ディレクトリ名</param>
 		/// <param name="_wildcard">拡張子検索名</param>
+		/// <param name="_cancelToken">画面を閉じたときの取消</param>
 		private void GetHCData(CommunicatorProxy _comProxy,
 											String _dirName,
-											String _wildcard)
+											String _wildcard,
+											CancellationToken _cancelToken)
 		{
 			// HCからのファイルリストを取得
 			var retErrorCode = CommunicationErrorCode.NONE;
@@ -746,8 +748,7 @@ namespace Welbetor.FM.FMHCSyncTool.UI.View
 				var util = new FMHCSyncDataUtility();
 				foreach(var file in fileList)
 				{
-					var cancelSource = m_cancelTokenSource;
-					if(cancelSource != null && cancelSource.IsCancellationRequested)
+					if(_cancelToken.IsCancellationRequested)
 					{
 						return;
 					}
