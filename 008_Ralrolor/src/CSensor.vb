@@ -286,9 +286,8 @@ Public Class CSensor
             Catch ex As Exception
                 ' A failure whose message contains the CMD1_UNSUP_OR_INVLD status name falls
                 ' back to EVI_VOLT_MEAS instead of failing. InStr is 1-based and returns 0
-                ' when the text is absent. The name must therefore appear after the first
-                ' character; a message that starts with it is rethrown.
-                If InStr(ex.Message, Ralrolor.MSP.CMessage.EStatusGeneral.CMD1_UNSUP_OR_INVLD.ToString) > 1 Then
+                ' when the text is absent, so any position above 0 counts as a match.
+                If InStr(ex.Message, Ralrolor.MSP.CMessage.EStatusGeneral.CMD1_UNSUP_OR_INVLD.ToString) > 0 Then
                     tMode = CModule.EMeasSimMode.EVI_VOLT_MEAS
                 Else
                     ' Every other exception from reading Mode reaches the caller.
@@ -319,7 +318,7 @@ Public Class CSensor
             Catch ex As Exception
                 ' Same Mode fallback as NativeUnits. Keep all seven copies of this test alike
                 ' if the status check changes.
-                If InStr(ex.Message, Ralrolor.MSP.CMessage.EStatusGeneral.CMD1_UNSUP_OR_INVLD.ToString) > 1 Then
+                If InStr(ex.Message, Ralrolor.MSP.CMessage.EStatusGeneral.CMD1_UNSUP_OR_INVLD.ToString) > 0 Then
                     tMode = CModule.EMeasSimMode.EVI_VOLT_MEAS
                 Else
                     Throw ex
@@ -347,7 +346,7 @@ Public Class CSensor
                 tMode = _ParentModule.Mode
             Catch ex As Exception
                 ' Same Mode fallback as NativeUnits.
-                If InStr(ex.Message, Ralrolor.MSP.CMessage.EStatusGeneral.CMD1_UNSUP_OR_INVLD.ToString) > 1 Then
+                If InStr(ex.Message, Ralrolor.MSP.CMessage.EStatusGeneral.CMD1_UNSUP_OR_INVLD.ToString) > 0 Then
                     tMode = CModule.EMeasSimMode.EVI_VOLT_MEAS
                 Else
                     Throw ex
@@ -374,7 +373,7 @@ Public Class CSensor
                 tMode = _ParentModule.Mode
             Catch ex As Exception
                 ' Same Mode fallback as NativeUnits.
-                If InStr(ex.Message, Ralrolor.MSP.CMessage.EStatusGeneral.CMD1_UNSUP_OR_INVLD.ToString) > 1 Then
+                If InStr(ex.Message, Ralrolor.MSP.CMessage.EStatusGeneral.CMD1_UNSUP_OR_INVLD.ToString) > 0 Then
                     tMode = CModule.EMeasSimMode.EVI_VOLT_MEAS
                 Else
                     Throw ex
@@ -401,7 +400,7 @@ Public Class CSensor
                 tMode = _ParentModule.Mode
             Catch ex As Exception
                 ' Same Mode fallback as NativeUnits.
-                If InStr(ex.Message, Ralrolor.MSP.CMessage.EStatusGeneral.CMD1_UNSUP_OR_INVLD.ToString) > 1 Then
+                If InStr(ex.Message, Ralrolor.MSP.CMessage.EStatusGeneral.CMD1_UNSUP_OR_INVLD.ToString) > 0 Then
                     tMode = CModule.EMeasSimMode.EVI_VOLT_MEAS
                 Else
                     Throw ex
@@ -428,7 +427,7 @@ Public Class CSensor
                 tMode = _ParentModule.Mode
             Catch ex As Exception
                 ' Same Mode fallback as NativeUnits.
-                If InStr(ex.Message, Ralrolor.MSP.CMessage.EStatusGeneral.CMD1_UNSUP_OR_INVLD.ToString) > 1 Then
+                If InStr(ex.Message, Ralrolor.MSP.CMessage.EStatusGeneral.CMD1_UNSUP_OR_INVLD.ToString) > 0 Then
                     tMode = CModule.EMeasSimMode.EVI_VOLT_MEAS
                 Else
                     Throw ex
@@ -455,7 +454,7 @@ Public Class CSensor
                 tMode = _ParentModule.Mode
             Catch ex As Exception
                 ' Same Mode fallback as NativeUnits.
-                If InStr(ex.Message, Ralrolor.MSP.CMessage.EStatusGeneral.CMD1_UNSUP_OR_INVLD.ToString) > 1 Then
+                If InStr(ex.Message, Ralrolor.MSP.CMessage.EStatusGeneral.CMD1_UNSUP_OR_INVLD.ToString) > 0 Then
                     tMode = CModule.EMeasSimMode.EVI_VOLT_MEAS
                 Else
                     Throw ex
