@@ -826,7 +826,7 @@ Public Class Communicator
             ' position sets i to numHeaderBytes - 1, and Next then ends the loop. The last header
             ' byte, index 11, is never tested for zero.
             For i = 0 To numHeaderBytes - 2
-                If theBytes(i) = 0 Then
+                If theBytes(0) = 0 Then
                     'there's a zero, so read another byte
                     ReDim cleanBytes(UBound(theBytes))
                     Dim x As Integer
@@ -1440,6 +1440,10 @@ Public Class Communicator
                         _WorkerThreadStatus = EWorkerThreadStatus.COMPLETED_WITH_ERROR
                         _WorkerThreadLastMessage = "Error finding modules: " & ex.Message
                     End Try
+                Else
+                    _WorkerThreadAbortFlag = False
+                    _WorkerThreadStatus = EWorkerThreadStatus.COMPLETED_SUCCESSFULLY
+                    _WorkerThreadLastMessage = "Complete"
                 End If
 
                 'go ahead and kill temp device
@@ -2837,9 +2841,9 @@ Public Class Communicator
                             End Try
 
                             'save the larger address encountered
-                            If bytesAddress + CUInt(numHexBytes - 1 - bytesCount - 1) > MaxAddress Then
+                            If CLng(bytesAddress) + (numHexBytes - 1 - bytesCount - 1) > MaxAddress Then
                                 'the -1-bytecount-1 is to account for the address bytes and the checksum
-                                MaxAddress = bytesAddress + CUInt(numHexBytes - 1 - bytesCount - 1)   'length is +1 index is o-base
+                                MaxAddress = CUInt(CLng(bytesAddress) + (numHexBytes - 1 - bytesCount - 1))   'length is +1 index is o-base
                             End If
 
                             'make an array of the appropriate length
@@ -3933,12 +3937,13 @@ Public Class Communicator
                         blockLength = blockLength + 1
                         ' With a mask, a block opens at the first True byte. It closes at 128
                         ' bytes, at the end of the array, or at the first False byte, and that
-                        ' closing False byte is counted in the block. Example: a run at 10..12
-                        ' followed by False at 13 goes out as 4 bytes, from 10 to 13. A False byte
+                        ' closing False byte is not sent. Example: a run at 10..12
+                        ' followed by False at 13 goes out as 3 bytes, from 10 to 12. A False byte
                         ' that doesn't follow a marked one never opens a block.
                         If blockLength = 128 Or i = UBound(ldmDataBytes) Or Not ldmDataMask(i) Then
                             sendBlock = True
                             blockStart = i + 1 - blockLength
+                            If Not ldmDataMask(i) Then blockLength = blockLength - 1
                         End If
                     End If
                 Else

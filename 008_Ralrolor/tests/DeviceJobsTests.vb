@@ -80,6 +80,24 @@ Public Class DeviceJobsTests
     End Sub
 
     <Fact>
+    Public Sub WorkerSearchForTheFirstDeviceWithoutItsModulesCompletes()
+        f.Comm.FindDevices(RunInSeparateThread:=True, FindAllModules:=False, StopAtFirstDevice:=True)
+        Dim status As Communicator.EWorkerThreadStatus, stackSN As String = Nothing
+        Try
+            For i As Integer = 1 To 400
+                status = f.Comm.WorkerThreadStatus
+                If status = Communicator.EWorkerThreadStatus.COMPLETED_SUCCESSFULLY Or status = Communicator.EWorkerThreadStatus.COMPLETED_WITH_ERROR Then Exit For
+                System.Threading.Thread.Sleep(50)
+            Next
+            If status = Communicator.EWorkerThreadStatus.COMPLETED_SUCCESSFULLY Then stackSN = Assert.Single(f.Comm.Devices).StackSN
+        Finally
+            f.Comm.FindDevices()
+        End Try
+        Assert.Equal(Communicator.EWorkerThreadStatus.COMPLETED_SUCCESSFULLY, status)
+        Assert.Equal("MDT5-0042", stackSN)
+    End Sub
+
+    <Fact>
     Public Sub ResetLeavesEveryModuleOffline()
         Try
             For round As Integer = 1 To 3
