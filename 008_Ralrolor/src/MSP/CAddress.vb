@@ -213,13 +213,21 @@ Namespace MSP
                             End If
 
                             '--- address parts will pass the low-byte-only getter/setters
-                            NetworkAddress = BitConverter.GetBytes(AddressToNetwork)(0)
-                            ' The parts go through the validating setters one at a time. If the
-                            ' bridge or module setter throws, the bytes already assigned keep
-                            ' their new values. On little-endian hosts GetBytes(...)(0) is the low
-                            ' byte, which equals the parsed number once the >255 checks pass.
-                            BridgeAddress = BitConverter.GetBytes(AddressToBridge)(0)
-                            ModuleAddress = BitConverter.GetBytes(AddressToModule)(0)
+                            Dim OldNetwork As Byte = _NetworkAddress
+                            Dim OldBridge As Byte = _BridgeAddress
+                            Try
+                                NetworkAddress = BitConverter.GetBytes(AddressToNetwork)(0)
+                                ' The parts go through the validating setters one at a time. If the
+                                ' bridge or module setter throws, the bytes already assigned get
+                                ' their old values back. On little-endian hosts GetBytes(...)(0) is the low
+                                ' byte, which equals the parsed number once the >255 checks pass.
+                                BridgeAddress = BitConverter.GetBytes(AddressToBridge)(0)
+                                ModuleAddress = BitConverter.GetBytes(AddressToModule)(0)
+                            Catch
+                                _NetworkAddress = OldNetwork
+                                _BridgeAddress = OldBridge
+                                Throw
+                            End Try
 
                         End If
 
