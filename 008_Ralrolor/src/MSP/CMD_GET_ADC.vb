@@ -262,10 +262,10 @@ Friend Class CMD_GET_ADC
             ' sample at 8*(n-1)+4, read in the machine's byte order by BitConverter. Integer
             ' division drops a trailing partial channel, so 20 bytes give NumChans 2. A 24-byte
             ' payload fills channels 1 to 3 and leaves channels 4 to 8 at tick 0 and sample -1.
-            If NumChans >= 1 And UBound(Response.Data) >= 8 Then
+            If NumChans >= 1 Then
                 _Channel1._Rsp_TickStamp = BitConverter.ToUInt32(Response.Data, 0)
                 _Channel1._Rsp_AdcData = BitConverter.ToInt32(Response.Data, 4)
-            ElseIf UBound(Response.Data) >= 4 And UBound(Response.Data) < 7 Then
+            ElseIf UBound(Response.Data) >= 3 And UBound(Response.Data) < 7 Then
                 _Channel1._Rsp_TickStamp = BitConverter.ToUInt32(Response.Data, 0)
                 _Channel1._Rsp_AdcData = -1
             Else
@@ -277,7 +277,7 @@ Friend Class CMD_GET_ADC
             If NumChans >= 2 Then
                 _Channel2._Rsp_TickStamp = BitConverter.ToUInt32(Response.Data, 8)
                 _Channel2._Rsp_AdcData = BitConverter.ToInt32(Response.Data, 12)
-            ElseIf UBound(Response.Data) >= 8 And UBound(Response.Data) < 15 Then
+            ElseIf UBound(Response.Data) >= 11 And UBound(Response.Data) < 15 Then
                 _Channel2._Rsp_TickStamp = BitConverter.ToUInt32(Response.Data, 8)
                 _Channel2._Rsp_AdcData = -1
             Else
@@ -288,7 +288,7 @@ Friend Class CMD_GET_ADC
             If NumChans >= 3 Then
                 _Channel3._Rsp_TickStamp = BitConverter.ToUInt32(Response.Data, 16)
                 _Channel3._Rsp_AdcData = BitConverter.ToInt32(Response.Data, 20)
-            ElseIf UBound(Response.Data) >= 16 And UBound(Response.Data) < 19 Then
+            ElseIf UBound(Response.Data) >= 19 And UBound(Response.Data) < 23 Then
                 _Channel3._Rsp_TickStamp = BitConverter.ToUInt32(Response.Data, 16)
                 _Channel3._Rsp_AdcData = -1
             Else
@@ -299,7 +299,7 @@ Friend Class CMD_GET_ADC
             If NumChans >= 4 Then
                 _Channel4._Rsp_TickStamp = BitConverter.ToUInt32(Response.Data, 24)
                 _Channel4._Rsp_AdcData = BitConverter.ToInt32(Response.Data, 28)
-            ElseIf UBound(Response.Data) >= 24 And UBound(Response.Data) < 27 Then
+            ElseIf UBound(Response.Data) >= 27 And UBound(Response.Data) < 31 Then
                 _Channel4._Rsp_TickStamp = BitConverter.ToUInt32(Response.Data, 24)
                 _Channel4._Rsp_AdcData = -1
             Else
@@ -310,7 +310,7 @@ Friend Class CMD_GET_ADC
             If NumChans >= 5 Then
                 _Channel5._Rsp_TickStamp = BitConverter.ToUInt32(Response.Data, 32)
                 _Channel5._Rsp_AdcData = BitConverter.ToInt32(Response.Data, 36)
-            ElseIf UBound(Response.Data) >= 32 And UBound(Response.Data) < 35 Then
+            ElseIf UBound(Response.Data) >= 35 And UBound(Response.Data) < 39 Then
                 _Channel5._Rsp_TickStamp = BitConverter.ToUInt32(Response.Data, 32)
                 _Channel5._Rsp_AdcData = -1
             Else
@@ -321,7 +321,7 @@ Friend Class CMD_GET_ADC
             If NumChans >= 6 Then
                 _Channel6._Rsp_TickStamp = BitConverter.ToUInt32(Response.Data, 40)
                 _Channel6._Rsp_AdcData = BitConverter.ToInt32(Response.Data, 44)
-            ElseIf UBound(Response.Data) >= 40 And UBound(Response.Data) < 43 Then
+            ElseIf UBound(Response.Data) >= 43 And UBound(Response.Data) < 47 Then
                 _Channel6._Rsp_TickStamp = BitConverter.ToUInt32(Response.Data, 40)
                 _Channel6._Rsp_AdcData = -1
             Else
@@ -332,7 +332,7 @@ Friend Class CMD_GET_ADC
             If NumChans >= 7 Then
                 _Channel7._Rsp_TickStamp = BitConverter.ToUInt32(Response.Data, 48)
                 _Channel7._Rsp_AdcData = BitConverter.ToInt32(Response.Data, 52)
-            ElseIf UBound(Response.Data) >= 48 And UBound(Response.Data) < 51 Then
+            ElseIf UBound(Response.Data) >= 51 And UBound(Response.Data) < 55 Then
                 _Channel7._Rsp_TickStamp = BitConverter.ToUInt32(Response.Data, 48)
                 _Channel7._Rsp_AdcData = -1
             Else
@@ -343,7 +343,7 @@ Friend Class CMD_GET_ADC
             If NumChans >= 8 Then
                 _Channel8._Rsp_TickStamp = BitConverter.ToUInt32(Response.Data, 56)
                 _Channel8._Rsp_AdcData = BitConverter.ToInt32(Response.Data, 60)
-            ElseIf UBound(Response.Data) >= 56 And UBound(Response.Data) < 59 Then
+            ElseIf UBound(Response.Data) >= 59 And UBound(Response.Data) < 63 Then
                 _Channel8._Rsp_TickStamp = BitConverter.ToUInt32(Response.Data, 56)
                 _Channel8._Rsp_AdcData = -1
             Else
