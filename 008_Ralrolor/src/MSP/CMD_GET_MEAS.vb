@@ -259,17 +259,16 @@ Public Class CMD_GET_MEAS
                 ' Layout: byte 0 is the individual status, byte 1 AROD, byte 2 RROD, byte 3 is not
                 ' read, and bytes 4 to 7 hold the measurement as a Single.
                 oChan._Rsp_StatusIndividual = Response.Data(offset + 0)
-                ' Convert.ToSByte on a Byte throws OverflowException for values above 127, so only
-                ' 0 to 127 are accepted here.
-                oChan._Rsp_AROD = Convert.ToSByte(Response.Data(offset + 1))
-                oChan._Rsp_RROD = Convert.ToSByte(Response.Data(offset + 2))
+                ' AROD and RROD are signed bytes; values above 127 are sign-extended to -128 to -1.
+                oChan._Rsp_AROD = CShort((CInt(Response.Data(offset + 1)) Xor 128) - 128)
+                oChan._Rsp_RROD = CShort((CInt(Response.Data(offset + 2)) Xor 128) - 128)
                 oChan._Rsp_Measurement = BitConverter.ToSingle(Response.Data, offset + 4)
                 offset += 8
 
             Case EGetMeasOperation.MEASUREMENT_AND_GET_MAXMIN
                 oChan._Rsp_StatusIndividual = Response.Data(offset + 0)
-                oChan._Rsp_AROD = Convert.ToSByte(Response.Data(offset + 1))
-                oChan._Rsp_RROD = Convert.ToSByte(Response.Data(offset + 2))
+                oChan._Rsp_AROD = CShort((CInt(Response.Data(offset + 1)) Xor 128) - 128)
+                oChan._Rsp_RROD = CShort((CInt(Response.Data(offset + 2)) Xor 128) - 128)
                 oChan._Rsp_Measurement = BitConverter.ToSingle(Response.Data, offset + 4)
                 ' Minimum and maximum follow the measurement, at bytes 8 to 11 and 12 to 15.
                 oChan._Rsp_Minimum = BitConverter.ToSingle(Response.Data, offset + 8)
@@ -314,7 +313,7 @@ Public Class CMD_GET_MEAS_CHAN
     Friend _Cmd_EnableChannel As Boolean
     Friend _Rsp_StatusIndividual As CMessage.EStatusIndividual
     ''' <summary>
-    ''' AROD and RROD are filled from single bytes, so they hold 0 to 127 despite the Int16 type.
+    ''' AROD and RROD are filled from single signed bytes, so they hold -128 to 127 despite the Int16 type.
     ''' </summary>
     Friend _Rsp_AROD As Int16
     Friend _Rsp_RROD As Int16
