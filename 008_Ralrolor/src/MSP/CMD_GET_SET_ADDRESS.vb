@@ -85,6 +85,7 @@ Friend Class CMD_GET_SET_ADDRESS
     Private Sub ClearRsp()
         _Rsp_StatusGeneral = CMessage.EStatusGeneral.GOOD
         _Rsp_StatusIndividual = CMessage.EStatusIndividual.GOOD
+        _Rsp_TempFlag = 0
         _Rsp_Address.Init()
     End Sub 'ClearRsp
 
