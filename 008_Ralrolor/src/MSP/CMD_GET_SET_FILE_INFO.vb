@@ -292,9 +292,9 @@ Friend Class CMD_GET_SET_FILE_INFO
             ' which file data is copied.
             If Response.Command2 = &H41S Then
                 i = 0
-                ' Holds Length-17 bytes for Length-18 data bytes, and the last byte stays zero.
-                ' Length 50 gives 33 bytes with 32 of data.
-                ReDim data(Response.Length - 18 - 1 + 1)
+                ' Holds the Length-18 data bytes.
+                ' Length 50 gives 32 bytes of data.
+                ReDim data(Response.Length - 18 - 1)
                 While i < Response.Length - 18
                     data(i) = Response.Data(i + 18)
                     i += 1
