@@ -54,14 +54,13 @@ Namespace MSP
         ClearRsp()
     End Sub
     ''' <summary>
-    ''' Resets the request to a clock read. Day, year and time of day come from the local clock, but
-    ''' the month is fixed at JAN. Reading Cmd_DateTime right after clearing therefore gives January
-    ''' of the current year with today's day and time.
+    ''' Resets the request to a clock read. Day, month, year and time of day come from the local
+    ''' clock. Reading Cmd_DateTime right after clearing therefore gives today's date and time.
     ''' </summary>
     Private Sub ClearCmd()
         _Cmd_DestAddress.Init()
         _Cmd_Operation = EGetSetRTClockOperation.GET_RTCLOCK
-        _Cmd_Month = CModule.EClockMonth.JAN
+        _Cmd_Month = Month(Now)
         _Cmd_Day = Day(Now)
         _Cmd_Year = Year(Now)
         _Cmd_Hour = Hour(Now)
