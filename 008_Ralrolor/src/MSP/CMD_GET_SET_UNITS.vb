@@ -267,11 +267,10 @@ Namespace MSP
     Private Sub ParseChan(ByRef oChan As CMD_GET_SET_UNITS_CHAN, ByRef offset As Int16)
         oChan._Rsp_StatusIndividual = Response.Data(offset + 0)
         oChan._Rsp_Units = Response.Data(offset + 1)
-        ' Convert.ToSByte throws OverflowException for bytes above 127, so only 0 to 127 can be
-        ' stored here.
-        oChan._Rsp_MaxLOD = Convert.ToSByte(Response.Data(offset + 2))
-        oChan._Rsp_MaxAROD = Convert.ToSByte(Response.Data(offset + 3))
-        oChan._Rsp_MaxRROD = Convert.ToSByte(Response.Data(offset + 4))
+        ' Each maximum value is one signed byte, so bytes above 127 are read as negative values.
+        oChan._Rsp_MaxLOD = CShort((CInt(Response.Data(offset + 2)) Xor 128) - 128)
+        oChan._Rsp_MaxAROD = CShort((CInt(Response.Data(offset + 3)) Xor 128) - 128)
+        oChan._Rsp_MaxRROD = CShort((CInt(Response.Data(offset + 4)) Xor 128) - 128)
         oChan._Rsp_UnitText = Communicator.ToAnsiStr(Response.Data, offset + 6, 7)
         ' BitConverter reads the Single in host byte order.
         oChan._Rsp_ConversionCoef = BitConverter.ToSingle(Response.Data, offset + 14)
