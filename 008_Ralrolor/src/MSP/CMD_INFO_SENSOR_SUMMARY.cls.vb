@@ -256,9 +256,9 @@ Public Class CMD_INFO_SENSOR_SUMMARY
         _Rsp_LSL = BitConverter.ToSingle(payload, 20)                                       'Single
         _Rsp_USL = BitConverter.ToSingle(payload, 24)                                       'Single
         ' Three signed limits are read from the consecutive bytes 28, 29 and 30.
-        _Rsp_MaxLoD = payload(28)                                                           'SByte
-        _Rsp_MaxARoD = payload(29)                                                          'SByte
-        _Rsp_MaxRRoD = payload(30)                                                          'SByte
+        _Rsp_MaxLoD = CSByte((CInt(payload(28)) Xor 128) - 128)                             'SByte
+        _Rsp_MaxARoD = CSByte((CInt(payload(29)) Xor 128) - 128)                            'SByte
+        _Rsp_MaxRRoD = CSByte((CInt(payload(30)) Xor 128) - 128)                            'SByte
         ' The short text takes 7 bytes (32..38), and the conversion factor follows at 40.
         _Rsp_ShortText = Communicator.ToAnsiStr(payload, 32, 7)                             'ByteString
         _Rsp_Conversion = BitConverter.ToSingle(payload, 40)                                'Single
