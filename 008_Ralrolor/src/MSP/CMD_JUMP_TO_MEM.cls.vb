@@ -169,7 +169,7 @@ Friend Class CMD_JUMP_TO_MEM
         Command.Init()
         Command.Preamble1 = CMessage.EPreamble1.COMMAND                         'Byte, 
         Command.Preamble2 = CMessage.EPreamble2.EXTENDED_ADDRESSING             'Byte, 
-        Command.Length = 0                                                      'Byte, 
+        Command.Length = 4                                                      'Byte, 
         Command.SrceAddress = &HF0                                              'Byte, 
         Command.DestAddress = _Cmd_DestAddress.NetworkAddress                   'Byte,
         ' 35 is the index given in the header. Command2 and Command3 carry the operation and the
@@ -181,6 +181,7 @@ Friend Class CMD_JUMP_TO_MEM
         Command.Counter = 0                                                     'Byte, 
         ' The address goes out most significant byte first. On a little-endian host, &H00012345
         ' gives 45 23 01 00 from GetBytes, and the loop reverses it to Data(0..3) = 00 01 23 45.
+        Command.Data = New Byte(3) {0, 0, 0, 0}
         Dim CnvtBytes As Byte() = System.BitConverter.GetBytes(_Cmd_MemAddress) 'UInt32, 
         For i = 0 To 3
             Command.Data(i) = CnvtBytes(3 - i)
