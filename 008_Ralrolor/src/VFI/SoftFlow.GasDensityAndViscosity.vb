@@ -114,7 +114,7 @@ CleanUp:
 		'UPGRADE_NOTE: dFdx was upgraded to dFdx_Renamed. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="A9E4979A-37FA-4718-9994-97DD76ED70A7"'
         Dim dFdx_Renamed As Double
         '******************** Modify the BWR paramters here.
-        d_est = (PressmPa * lcl_GasEquData.m) / (8314.33! * TempK)
+        d_est = PressmPa / (8314.33! * TempK)
         ' first determine what gas we are working with
         If UCase(BWRentry.GasName) <> UCase(lcl_GasEquData.strGas) Then
             ' Names here are compared with case, unlike the UCase test above. The row numbers must
@@ -147,7 +147,7 @@ CleanUp:
         ' kmol/m3. If the limit is reached, the last estimate is used and no error is raised.
         Do While LoopCnter <= 10000
             Pest = -PressmPa + 8314.33! * TempK * d_est + (A0 * 8314.33! * TempK - aa - cc / TempK ^ 2) * ((d_est) ^ 2) + (B0 * 8314.33! * TempK - b) * (d_est ^ 3) + b * C * d_est ^ 6 + cc_tk4 * d_est ^ 3 / (TempK ^ 2) * (1 + Gamma * d_est ^ 2) * Math.Exp(-Gamma * d_est ^ 2)
-            dFdx_Renamed = 8314.33! * TempK + 2 * (A0 * 8314.33! * TempK - aa - cc / TempK ^ 2) + 3 * (B0 * 8314.33! * TempK - b) * d_est ^ 2 + 6 * b * C * d_est ^ 5 + Math.Exp(-Gamma * d_est ^ 2) * (3 * cc_tk4 * d_est ^ 2 / TempK ^ 2 + 5 * cc_tk4 * Gamma * d_est ^ 4 / TempK ^ 2) + (cc_tk4 * d_est ^ 3 / TempK ^ 2 + cc_tk4 * Gamma * d_est ^ 5 / TempK ^ 2) * (-2 * Gamma * d_est * Math.Exp(-Gamma * d_est ^ 2))
+            dFdx_Renamed = 8314.33! * TempK + 2 * (A0 * 8314.33! * TempK - aa - cc / TempK ^ 2) * d_est + 3 * (B0 * 8314.33! * TempK - b) * d_est ^ 2 + 6 * b * C * d_est ^ 5 + Math.Exp(-Gamma * d_est ^ 2) * (3 * cc_tk4 * d_est ^ 2 / TempK ^ 2 + 5 * cc_tk4 * Gamma * d_est ^ 4 / TempK ^ 2) + (cc_tk4 * d_est ^ 3 / TempK ^ 2 + cc_tk4 * Gamma * d_est ^ 5 / TempK ^ 2) * (-2 * Gamma * d_est * Math.Exp(-Gamma * d_est ^ 2))
             ddes_Real = d_est - (Pest / dFdx_Renamed)
 
             If (Math.Abs(d_est - ddes_Real) <= 0.0000001) Then
