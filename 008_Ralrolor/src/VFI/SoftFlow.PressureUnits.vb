@@ -67,7 +67,7 @@ Partial Friend Class SoftFlow
                     Case "INWC@60F", "INH2O@ 60F", "INH2O@60F"
                         ConversionFactor = 407.1807
                     Case "KG/SQ CM"
-                        ConversionFactor = 1.00323
+                        ConversionFactor = 1.033227
                     Case "KPA"
                         ConversionFactor = 101.325
                     Case "MBAR"
@@ -161,15 +161,15 @@ Partial Friend Class SoftFlow
                     Case "CMHG", "CMHG@0C", "CMHG@ 0C", "CMHGA@ 0C", "CMHGA"
                         ConversionFactor = 1
                     Case "CMWC", "CMH2O", "CMWC@20C", "CMH2O@ 20C"
-                        ConversionFactor = 0.15500031
+                        ConversionFactor = 13.619558
                     Case "CMWC@4C", "CMH2O@ 4C"
-                        ConversionFactor = 0.15472595
+                        ConversionFactor = 13.595443
                     Case "CMWC@60F", "CMH2O@ 60F"
-                        ConversionFactor = 0.15487309
+                        ConversionFactor = 13.6086645
                     Case "INHG", "INHG@0C", "INHG@ 0C", "INHGA@ 0C", "INHGA"
                         ConversionFactor = 0.39370078
                     Case "INWC", "INH2O", "INWC@20C", "INH2O@ 20C", "INH2O@20C"
-                        ConversionFactor = 0.061023746
+                        ConversionFactor = 5.3620307
                     Case "INWC@4C", "INH2O@ 4C", "INH2O@4C"
                         ConversionFactor = 5.3526
                     Case "INWC@60F", "INH2O@ 60F", "INH2O@60F"
@@ -181,19 +181,19 @@ Partial Friend Class SoftFlow
                     Case "MBAR"
                         ConversionFactor = 13.3322
                     Case "MMWC@20C", "MMH2O@ 20C"
-                        ConversionFactor = 1.550003
+                        ConversionFactor = 136.19558
                     Case "MMWC@4C", "MMH2O@ 4C"
-                        ConversionFactor = 1.5472596
+                        ConversionFactor = 135.95443
                     Case "MMWC@60F", "MMH2O@ 60F"
-                        ConversionFactor = 1.5487309
+                        ConversionFactor = 136.086645
                     Case "MMHG", "MMHG@0C", "MMHG@ 0C", "MMHGA@ 0C", "MMHGA"
                         ConversionFactor = 10.0
                     Case "MMWC", "MMH2O", "MMWC@20C", "MMH2O@ 20C"
-                        ConversionFactor = 1.550003
+                        ConversionFactor = 136.19558
                     Case "MMWC@4C", "MMH2O@ 4C"
-                        ConversionFactor = 1.5472596
+                        ConversionFactor = 135.95443
                     Case "MMWC@60F", "MMH2O@ 60F"
-                        ConversionFactor = 1.5487309
+                        ConversionFactor = 136.086645
                     Case dpunits_psi, "PSIA"
                         ConversionFactor = 0.193368
                     Case Else
@@ -209,7 +209,7 @@ Partial Friend Class SoftFlow
                     Case "BAR"
                         ConversionFactor = 0.0009790395
                     Case "CMHG", "CMHG@0C", "CMHG@ 0C", "CMHGA@ 0C", "CMHGA"
-                        ConversionFactor = 6.4516
+                        ConversionFactor = 0.07342382
                     Case "CMWC", "CMH2O", "CMWC@20C", "CMH2O@ 20C"
                         ConversionFactor = 1.0#
                     Case "CMWC@4C", "CMH2O@ 4C"
@@ -217,7 +217,7 @@ Partial Friend Class SoftFlow
                     Case "CMWC@60F", "CMH2O@ 60F"
                         ConversionFactor = 0.99917924
                     Case "INHG", "INHG@0C", "INHG@ 0C", "INHGA@ 0C", "INHGA"
-                        ConversionFactor = 2.54
+                        ConversionFactor = 0.028907017
                     Case "INWC", "INH2O", "INWC@20C", "INH2O@ 20C", "INH2O@20C"
                         ConversionFactor = 0.39370078
                     Case "INWC@4C", "INH2O@ 4C", "INH2O@4C"
@@ -225,13 +225,13 @@ Partial Friend Class SoftFlow
                     Case "INWC@60F", "INH2O@ 60F", "INH2O@60F"
                         ConversionFactor = 0.39337763
                     Case "KG/SQ CM"
-                        ConversionFactor = 9.790394E-05
+                        ConversionFactor = 0.0009983422
                     Case "KPA"
                         ConversionFactor = 0.09789018
                     Case "MBAR"
                         ConversionFactor = 0.97903943
                     Case "MMHG", "MMHG@0C", "MMHG@ 0C", "MMHGA@ 0C", "MMHGA"
-                        ConversionFactor = 64.516
+                        ConversionFactor = 0.73423822
                     Case "MMWC", "MMH2O", "MMWC@20C", "MMH2O@ 20C"
                         ConversionFactor = 10.0
                     Case "MMWC@4C", "MMH2O@ 4C"
@@ -252,15 +252,15 @@ Partial Friend Class SoftFlow
                     Case "BAR"
                         ConversionFactor = 0.0009807753
                     Case "CMHG", "CMHG@0C", "CMHG@ 0C", "CMHGA@ 0C", "CMHGA"
-                        ConversionFactor = 6.4630394
+                        ConversionFactor = 0.073554058
                     Case "CMWC", "CMH2O", "CMWC@20C", "CMH2O@ 20C"
                         ConversionFactor = 1.0017731
                     Case "CMWC@4C", "CMH2O@ 4C"
                         ConversionFactor = 1.0#
                     Case "CMWC@60F", "CMH2O@ 60F"
-                        ConversionFactor = 1.0095091
+                        ConversionFactor = 1.0009509
                     Case "INHG", "INHG@0C", "INHG@ 0C", "INHGA@ 0C", "INHGA"
-                        ConversionFactor = 2.535504
+                        ConversionFactor = 0.028958291
                     Case "INWC", "INH2O", "INWC@20C", "INH2O@ 20C", "INH2O@20C"
                         ConversionFactor = 0.39439887
                     Case "INWC@4C", "INH2O@ 4C", "INH2O@4C"
@@ -280,7 +280,7 @@ Partial Friend Class SoftFlow
                     Case "MMWC@4C", "MMH2O@ 4C"
                         ConversionFactor = 10.0#
                     Case "MMWC@60F", "MMH2O@ 60F"
-                        ConversionFactor = 10.09509
+                        ConversionFactor = 10.009509
                     Case dpunits_psi, "PSIA"
                         ConversionFactor = 0.0142229
                     Case Else
@@ -295,7 +295,7 @@ Partial Friend Class SoftFlow
                     Case "BAR"
                         ConversionFactor = 0.0009798437
                     Case "CMHG", "CMHG@0C", "CMHG@ 0C", "CMHGA@ 0C", "CMHGA"
-                        ConversionFactor = 6.4568996
+                        ConversionFactor = 0.073482596
                     Case "CMWC", "CMH2O", "CMWC@20C", "CMH2O@ 20C"
                         ConversionFactor = 1.0008215
                     Case "CMWC@4C", "CMH2O@ 4C"
@@ -303,7 +303,7 @@ Partial Friend Class SoftFlow
                     Case "CMWC@60F", "CMH2O@ 60F"
                         ConversionFactor = 1.0#
                     Case "INHG", "INHG@0C", "INHG@ 0C", "INHGA@ 0C", "INHGA"
-                        ConversionFactor = 2.5420866
+                        ConversionFactor = 0.028930156
                     Case "INWC", "INH2O", "INWC@20C", "INH2O@ 20C", "INH2O@20C"
                         ConversionFactor = 0.3940242
                     Case "INWC@4C", "INH2O@ 4C", "INH2O@4C"
@@ -311,7 +311,7 @@ Partial Friend Class SoftFlow
                     Case "INWC@60F", "INH2O@ 60F", "INH2O@60F"
                         ConversionFactor = 0.39370078
                     Case "KG/SQ CM"
-                        ConversionFactor = 9.798437E-05
+                        ConversionFactor = 0.0009990122
                     Case "KPA"
                         ConversionFactor = 0.097969644
                     Case "MBAR"
@@ -340,11 +340,11 @@ Partial Friend Class SoftFlow
                     Case "CMHG", "CMHG@0C", "CMHG@ 0C", "CMHGA@ 0C", "CMHGA"
                         ConversionFactor = 2.54
                     Case "CMWC", "CMH2O", "CMWC@20C", "CMH2O@ 20C"
-                        ConversionFactor = 0.39370078
+                        ConversionFactor = 34.593677
                     Case "CMWC@4C", "CMH2O@ 4C"
-                        ConversionFactor = 0.39300394
+                        ConversionFactor = 34.532425
                     Case "CMWC@60F", "CMH2O@ 60F"
-                        ConversionFactor = 0.39337763
+                        ConversionFactor = 34.566008
                     Case "INHG", "INHG@0C", "INHG@ 0C", "INHGA@ 0C", "INHGA"
                         ConversionFactor = 1.0#
                     Case "INWC", "INH2O", "INWC@20C", "INH2O@ 20C", "INH2O@20C"
@@ -362,11 +362,11 @@ Partial Friend Class SoftFlow
                     Case "MMHG", "MMHG@0C", "MMHG@ 0C", "MMHGA@ 0C", "MMHGA"
                         ConversionFactor = 25.4
                     Case "MMWC", "MMH2O", "MMWC@20C", "MMH2O@ 20C"
-                        ConversionFactor = 3.937008
+                        ConversionFactor = 345.93677
                     Case "MMWC@4C", "MMH2O@ 4C"
-                        ConversionFactor = 3.9300394
+                        ConversionFactor = 345.32425
                     Case "MMWC@60F", "MMH2O@ 60F"
-                        ConversionFactor = 3.9337764
+                        ConversionFactor = 345.66008
                     Case dpunits_psi, "PSIA"
                         ConversionFactor = 0.49115416
                     Case Else
@@ -381,7 +381,7 @@ Partial Friend Class SoftFlow
                     Case "BAR"
                         ConversionFactor = 0.00248676
                     Case "CMHG", "CMHG@0C", "CMHG@ 0C", "CMHGA@ 0C", "CMHGA"
-                        ConversionFactor = 16.387064
+                        ConversionFactor = 0.1864965
                     Case "CMWC", "CMH2O", "CMWC@20C", "CMH2O@ 20C"
                         ConversionFactor = 2.54
                     Case "CMWC@4C", "CMH2O@ 4C"
@@ -389,7 +389,7 @@ Partial Friend Class SoftFlow
                     Case "CMWC@60F", "CMH2O@ 60F"
                         ConversionFactor = 2.5379152
                     Case "INHG", "INHG@0C", "INHG@ 0C", "INHGA@ 0C", "INHGA"
-                        ConversionFactor = 6.4516
+                        ConversionFactor = 0.07342382
                     Case "INWC", "INH2O", "INWC@20C", "INH2O@ 20C", "INH2O@20C"
                         ConversionFactor = 1.0#
                     Case "INWC@4C", "INH2O@ 4C", "INH2O@4C"
@@ -397,13 +397,13 @@ Partial Friend Class SoftFlow
                     Case "INWC@60F", "INH2O@ 60F", "INH2O@60F"
                         ConversionFactor = 0.9991792
                     Case "KG/SQ CM"
-                        ConversionFactor = 0.00024867602
+                        ConversionFactor = 0.0025354329
                     Case "KPA"
                         ConversionFactor = 0.24864107
                     Case "MBAR"
                         ConversionFactor = 2.4867601
                     Case "MMHG", "MMHG@0C", "MMHG@ 0C", "MMHGA@ 0C", "MMHGA"
-                        ConversionFactor = 163.87064
+                        ConversionFactor = 1.864965
                     Case "MMWC", "MMH2O", "MMWC@20C", "MMH2O@ 20C"
                         ConversionFactor = 25.4
                     Case "MMWC@4C", "MMH2O@ 4C"
@@ -483,7 +483,7 @@ Partial Friend Class SoftFlow
                     Case "INWC@60F", "INH2O@ 60F", "INH2O@60F"
                         ConversionFactor = 1.0#
                     Case "KG/SQ CM"
-                        ConversionFactor = 0.0002488803
+                        ConversionFactor = 0.002537491
                     Case "KPA"
                         ConversionFactor = 0.2488429
                     Case "MBAR"
@@ -506,39 +506,39 @@ Partial Friend Class SoftFlow
             Case "KG/SQ CM"
                 Select Case cTo
                     Case "ATM"
-                        ConversionFactor = 9.67841E-05
+                        ConversionFactor = 0.967841
                     Case "BAR"
-                        ConversionFactor = 9.80665E-05
+                        ConversionFactor = 0.980665
                     Case "CMHG", "CMHG@0C", "CMHG@ 0C", "CMHGA@ 0C", "CMHGA"
                         ConversionFactor = 73.5559
                     Case "CMWC", "CMH2O", "CMWC@20C", "CMH2O@ 20C"
-                        ConversionFactor = 10214.094
+                        ConversionFactor = 1001.8013
                     Case "CMWC@4C", "CMH2O@ 4C"
-                        ConversionFactor = 10196.015
+                        ConversionFactor = 1000.0292
                     Case "CMWC@60F", "CMH2O@ 60F"
-                        ConversionFactor = 10205.71
+                        ConversionFactor = 1000.9888
                     Case "INHG", "INHG@0C", "INHG@ 0C", "INHGA@ 0C", "INHGA"
                         ConversionFactor = 28.959
                     Case "INWC", "INH2O", "INWC@20C", "INH2O@ 20C", "INH2O@20C"
-                        ConversionFactor = 4021.2966
+                        ConversionFactor = 394.40997
                     Case "INWC@4C", "INH2O@ 4C", "INH2O@4C"
                         ConversionFactor = 393.7116
                     Case "INWC@60F", "INH2O@ 60F", "INH2O@60F"
-                        ConversionFactor = 4017.996
+                        ConversionFactor = 394.09007
                     Case "KG/SQ CM"
                         ConversionFactor = 1.0#
                     Case "KPA"
                         ConversionFactor = 98.06652
                     Case "MBAR"
-                        ConversionFactor = 0.0980665
+                        ConversionFactor = 980.665
                     Case "MMHG", "MMHG@0C", "MMHG@ 0C", "MMHGA@ 0C", "MMHGA"
                         ConversionFactor = 735.559
                     Case "MMWC", "MMH2O", "MMWC@20C", "MMH2O@ 20C"
-                        ConversionFactor = 102140.94
+                        ConversionFactor = 10018.013
                     Case "MMWC@4C", "MMH2O@ 4C"
-                        ConversionFactor = 101960.14
+                        ConversionFactor = 10000.292
                     Case "MMWC@60F", "MMH2O@ 60F"
-                        ConversionFactor = 102057.1
+                        ConversionFactor = 10009.888
                     Case dpunits_psi, "PSIA"
                         ConversionFactor = 14.223343
                     Case Else
@@ -641,15 +641,15 @@ Partial Friend Class SoftFlow
                     Case "CMHG", "CMHG@0C", "CMHG@ 0C", "CMHGA@ 0C", "CMHGA"
                         ConversionFactor = .1
                     Case "CMWC", "CMH2O", "CMWC@20C", "CMH2O@ 20C"
-                        ConversionFactor = 0.015500031
+                        ConversionFactor = 1.3619558
                     Case "CMWC@4C", "CMH2O@ 4C"
-                        ConversionFactor = 0.015472596
+                        ConversionFactor = 1.3595443
                     Case "CMWC@60F", "CMH2O@ 60F"
-                        ConversionFactor = 0.015487309
+                        ConversionFactor = 1.3608665
                     Case "INHG", "INHG@0C", "INHG@ 0C", "INHGA@ 0C", "INHGA"
                         ConversionFactor = 0.03937008
                     Case "INWC", "INH2O", "INWC@20C", "INH2O@ 20C", "INH2O@20C"
-                        ConversionFactor = 0.6102374
+                        ConversionFactor = 0.5362031
                     Case "INWC@4C", "INH2O@ 4C", "INH2O@4C"
                         ConversionFactor = 0.53526
                     Case "INWC@60F", "INH2O@ 60F", "INH2O@60F"
@@ -663,11 +663,11 @@ Partial Friend Class SoftFlow
                     Case "MMHG", "MMHG@0C", "MMHG@ 0C", "MMHGA@ 0C", "MMHGA"
                         ConversionFactor = 1
                     Case "MMWC", "MMH2O", "MMWC@20C", "MMH2O@ 20C"
-                        ConversionFactor = 0.15500031
+                        ConversionFactor = 13.619558
                     Case "MMWC@4C", "MMH2O@ 4C"
-                        ConversionFactor = 0.15472595
+                        ConversionFactor = 13.595443
                     Case "MMWC@60F", "MMH2O@ 60F"
-                        ConversionFactor = 0.15487309
+                        ConversionFactor = 13.6086645
                     Case dpunits_psi, "PSIA"
                         ConversionFactor = 0.0193368
                     Case Else
@@ -682,7 +682,7 @@ Partial Friend Class SoftFlow
                     Case "BAR"
                         ConversionFactor = 0.00009790394
                     Case "CMHG", "CMHG@0C", "CMHG@ 0C", "CMHGA@ 0C", "CMHGA"
-                        ConversionFactor = 0.64516
+                        ConversionFactor = 0.007342382
                     Case "CMWC", "CMH2O", "CMWC@20C", "CMH2O@ 20C"
                         ConversionFactor = 0.1
                     Case "CMWC@4C", "CMH2O@ 4C"
@@ -690,7 +690,7 @@ Partial Friend Class SoftFlow
                     Case "CMWC@60F", "CMH2O@ 60F"
                         ConversionFactor = 0.09991792
                     Case "INHG", "INHG@0C", "INHG@ 0C", "INHGA@ 0C", "INHGA"
-                        ConversionFactor = 0.254
+                        ConversionFactor = 0.002890702
                     Case "INWC", "INH2O", "INWC@20C", "INH2O@ 20C", "INH2O@20C"
                         ConversionFactor = 0.03937008
                     Case "INWC@4C", "INH2O@ 4C", "INH2O@4C"
@@ -698,13 +698,13 @@ Partial Friend Class SoftFlow
                     Case "INWC@60F", "INH2O@ 60F", "INH2O@60F"
                         ConversionFactor = 0.039337765
                     Case "KG/SQ CM"
-                        ConversionFactor = 9.790394E-06
+                        ConversionFactor = 9.983422E-05
                     Case "KPA"
                         ConversionFactor = 0.009789019
                     Case "MBAR"
                         ConversionFactor = 0.097903945
                     Case "MMHG", "MMHG@0C", "MMHG@ 0C", "MMHGA@ 0C", "MMHGA"
-                        ConversionFactor = 6.4516
+                        ConversionFactor = 0.07342382
                     Case "MMWC", "MMH2O", "MMWC@20C", "MMH2O@ 20C"
                         ConversionFactor = 1.0#
                     Case "MMWC@4C", "MMH2O@ 4C"
@@ -726,15 +726,15 @@ Partial Friend Class SoftFlow
                     Case "BAR"
                         ConversionFactor = 9.807754E-05
                     Case "CMHG", "CMHG@0C", "CMHG@ 0C", "CMHGA@ 0C", "CMHGA"
-                        ConversionFactor = 0.64630395
+                        ConversionFactor = 0.0073554058
                     Case "CMWC", "CMH2O", "CMWC@20C", "CMH2O@ 20C"
                         ConversionFactor = 0.10017731
                     Case "CMWC@4C", "CMH2O@ 4C"
                         ConversionFactor = 0.1
                     Case "CMWC@60F", "CMH2O@ 60F"
-                        ConversionFactor = 0.100950904
+                        ConversionFactor = 0.10009509
                     Case "INHG", "INHG@0C", "INHG@ 0C", "INHGA@ 0C", "INHGA"
-                        ConversionFactor = 0.2535504
+                        ConversionFactor = 0.0028958291
                     Case "INWC", "INH2O", "INWC@20C", "INH2O@ 20C", "INH2O@20C"
                         ConversionFactor = 0.039439887
                     Case "INWC@4C", "INH2O@ 4C", "INH2O@4C"
@@ -754,7 +754,7 @@ Partial Friend Class SoftFlow
                     Case "MMWC@4C", "MMH2O@ 4C"
                         ConversionFactor = 1.0#
                     Case "MMWC@60F", "MMH2O@ 60F"
-                        ConversionFactor = 1.0095091
+                        ConversionFactor = 1.0009509
                     Case dpunits_psi, "PSIA"
                         ConversionFactor = 0.00142229
                     Case Else
@@ -770,7 +770,7 @@ Partial Friend Class SoftFlow
                     Case "BAR"
                         ConversionFactor = 9.798437E-05
                     Case "CMHG", "CMHG@0C", "CMHG@ 0C", "CMHGA@ 0C", "CMHGA"
-                        ConversionFactor = 0.64568996
+                        ConversionFactor = 0.0073482596
                     Case "CMWC", "CMH2O", "CMWC@20C", "CMH2O@ 20C"
                         ConversionFactor = 0.100082144
                     Case "CMWC@4C", "CMH2O@ 4C"
@@ -778,7 +778,7 @@ Partial Friend Class SoftFlow
                     Case "CMWC@60F", "CMH2O@ 60F"
                         ConversionFactor = 0.1
                     Case "INHG", "INHG@0C", "INHG@ 0C", "INHGA@ 0C", "INHGA"
-                        ConversionFactor = 0.25420865
+                        ConversionFactor = 0.0028930156
                     Case "INWC", "INH2O", "INWC@20C", "INH2O@ 20C", "INH2O@20C"
                         ConversionFactor = 0.039402418
                     Case "INWC@4C", "INH2O@ 4C", "INH2O@4C"
@@ -786,7 +786,7 @@ Partial Friend Class SoftFlow
                     Case "INWC@60F", "INH2O@ 60F", "INH2O@60F"
                         ConversionFactor = 0.03937008
                     Case "KG/SQ CM"
-                        ConversionFactor = 9.798437E-06
+                        ConversionFactor = 9.990122E-05
                     Case "KPA"
                         ConversionFactor = 0.009796965
                     Case "MBAR"
