@@ -422,7 +422,7 @@ Namespace VFI
             bnTable(48) = 5
             bnTable(49) = 5
             bnTable(50) = 6
-            bnTable(51) = 0
+            bnTable(51) = 6
             bnTable(52) = 6
             bnTable(53) = 7
             bnTable(54) = 8
