@@ -468,7 +468,7 @@ Partial Friend Class SoftFlow
         For Index = 13 To 58
             Rn = fcnComposition(Index)
             Bterm = StatePar(Index, 5)
-            Term2 = bnTable(Index)
+            Term2 = cnTable(Index)
             Term3 = knTable(Index)
             Term1 = bnTable(Index)
             tn1 = Term2 * Term3 * (FktDs ^ Term3)
@@ -588,8 +588,8 @@ Partial Friend Class SoftFlow
                         If GasMixtureProperties.GasComp(ThirdIndex).Selected Then 'Only select gasses are used
                             Gas2 = SyncZFactorTables(GasMixtureProperties.GasComp(ThirdIndex).GasName)
                             If Gas2 > 0 Then
-                                Mol1 = GasMixtureProperties.GasComp(Gas1).MolePct / 100
-                                Mol2 = GasMixtureProperties.GasComp(Gas2).MolePct / 100
+                                Mol1 = GasMixtureProperties.GasComp(SecondIndex).MolePct / 100
+                                Mol2 = GasMixtureProperties.GasComp(ThirdIndex).MolePct / 100
                                 k12 = fcnBinaryPar(Gas1, Gas2)
                                 KAppa1 = StatePar(FirstIndex, 5)
                                 DD1 = CharPar(Gas1, 3)
@@ -706,7 +706,7 @@ Partial Friend Class SoftFlow
                     ''  of the representative volumes of the components, obtained
                     ''  from Equation (52) of Reference 1.
 
-                    Vn1 = GasMixtureProperties.GasComp(first).MolePct / 100
+                    Vn1 = GasMixtureProperties.GasComp(idx).MolePct / 100
                     gamman = CharPar(first, 3)
                     volnt = volnt + Vn1 * (gamman ^ 2.5)
                 End If
@@ -728,7 +728,7 @@ Partial Friend Class SoftFlow
             If GasMixtureProperties.GasComp(idx).Selected Then 'Only select gasses are used
                 first = SyncZFactorTables(GasMixtureProperties.GasComp(idx).GasName)
                 If first > 0 Then
-                    For second = LowerBound + 1 To UpperBound
+                    For second = idx + 1 To UpperBound
                         If GasMixtureProperties.GasComp(second).Selected Then 'Only select gasses are used
                             secondGas = SyncZFactorTables(GasMixtureProperties.GasComp(second).GasName)
                             If secondGas > 0 Then
@@ -738,8 +738,8 @@ Partial Friend Class SoftFlow
                                 '            gets Kbar(N,M) for N > M.
 
                                 'Need to convert XN and XM from percent to fractions
-                                Vn1 = GasMixtureProperties.GasComp(first).MolePct / 100
-                                Vn2 = GasMixtureProperties.GasComp(secondGas).MolePct / 100
+                                Vn1 = GasMixtureProperties.GasComp(idx).MolePct / 100
+                                Vn2 = GasMixtureProperties.GasComp(second).MolePct / 100
                                 gammanexp = InteractPar(first, secondGas, 3)
                                 gamman = CharPar(first, 3)
                                 Vn1Vn2 = CharPar(secondGas, 3)
@@ -767,12 +767,12 @@ Partial Friend Class SoftFlow
     Private Function fcnOrientation() As Double
 
         Dim Comp, value, compm, St2, useg, usegm, interact As Double
-        Dim first, second As Integer
+        Dim first, second, firstGas, secondGas As Integer
         St2 = 0
         For first = LowerBound To UpperBound
             If GasMixtureProperties.GasComp(first).Selected = 1 Then 'Only select gasses are used
                 Comp = GasMixtureProperties.GasComp(first).MolePct / 100
-                useg = CharPar(first, 4)
+                useg = CharPar(SyncZFactorTables(GasMixtureProperties.GasComp(first).GasName), 4)
                 St2 = St2 + Comp * useg
             End If
         Next first
@@ -781,14 +781,16 @@ Partial Friend Class SoftFlow
         value = 0
         For first = LowerBound To UpperBound - 1
             If GasMixtureProperties.GasComp(first).Selected Then 'Only select gasses are used
-                For second = LowerBound + 1 To UpperBound
+                For second = first + 1 To UpperBound
                     If GasMixtureProperties.GasComp(second).Selected Then 'Only select gasses are used
+                        firstGas = SyncZFactorTables(GasMixtureProperties.GasComp(first).GasName)
+                        secondGas = SyncZFactorTables(GasMixtureProperties.GasComp(second).GasName)
                         Comp = GasMixtureProperties.GasComp(first).MolePct / 100
                         compm = GasMixtureProperties.GasComp(second).MolePct / 100
-                        interact = InteractPar(first, second, 4)
-                        useg = CharPar(first, 4)
-                        usegm = CharPar(second, 4)
-                        value = St2 + Comp * compm * (interact - 1) * (useg + usegm)
+                        interact = InteractPar(firstGas, secondGas, 4)
+                        useg = CharPar(firstGas, 4)
+                        usegm = CharPar(secondGas, 4)
+                        If firstGas > 0 And secondGas > 0 Then value = value + Comp * compm * (interact - 1) * (useg + usegm)
                     End If
                 Next second
             End If
@@ -820,12 +822,12 @@ Partial Friend Class SoftFlow
             If GasMixtureProperties.GasComp(first).Selected Then 'Only select gasses are used
                 bdkn = SyncZFactorTables(GasMixtureProperties.GasComp(first).GasName)
                 If bdkn > 0 Then
-                    For second = LowerBound + 1 To UpperBound
+                    For second = first + 1 To UpperBound
                         If GasMixtureProperties.GasComp(second).Selected Then 'Only select gasses are used
                             bdknm = SyncZFactorTables(GasMixtureProperties.GasComp(second).GasName)
                             If bdknm > 0 Then
-                                Bk12kmn12 = GasMixtureProperties.GasComp(bdkn).MolePct / 100
-                                compm = GasMixtureProperties.GasComp(bdknm).MolePct / 100
+                                Bk12kmn12 = GasMixtureProperties.GasComp(first).MolePct / 100
+                                compm = GasMixtureProperties.GasComp(second).MolePct / 100
                                 parn = InteractPar(bdkn, bdknm, 2)
                                 bdkn1 = CharPar(bdkn, 2)
                                 bdkn2 = CharPar(bdknm, 2)
@@ -875,7 +877,7 @@ Partial Friend Class SoftFlow
         For first = LowerBound To UpperBound
             If GasMixtureProperties.GasComp(first).Selected Then 'Only select gasses are used
                 comp = GasMixtureProperties.GasComp(first).MolePct / 100
-                st1 = htTable(first)
+                st1 = htTable(SyncZFactorTables(GasMixtureProperties.GasComp(first).GasName))
                 ' Only like terms contribute: each selected component adds its squared mole
                 ' fraction times its htTable entry, so 90 % with an entry of 1 adds 0.81.
                 value = value + (comp ^ 2) * st1
