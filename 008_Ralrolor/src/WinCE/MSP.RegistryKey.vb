@@ -238,8 +238,8 @@ Friend NotInheritable Class RegistryKey
         Dim res = m_parent.Agent.SendData(cmd)
 
         If TypeOf res Is TimeoutResponse Then Throw New TimeoutException()
-        ' When the agent gives no response, the caller gets Nothing instead of an array.
-        If res Is Nothing Then Return Nothing
+        ' When the agent gives no key list, the caller gets Nothing instead of an array.
+        If Not TypeOf res Is RegistryKeyListResponse Then Return Nothing
 
         Return TryCast(res, RegistryKeyListResponse).SubKeys
     End Function
@@ -271,7 +271,7 @@ Friend NotInheritable Class RegistryKey
         Dim res = m_parent.Agent.SendData(cmd)
 
         If TypeOf res Is TimeoutResponse Then Throw New TimeoutException()
-        If res Is Nothing Then Return Nothing
+        If Not TypeOf res Is GetRegistryValueResponse Then Return Nothing
 
         Return TryCast(res, GetRegistryValueResponse).Value
     End Function
@@ -284,7 +284,7 @@ Friend NotInheritable Class RegistryKey
         Dim res = m_parent.Agent.SendData(cmd)
 
         If TypeOf res Is TimeoutResponse Then Throw New TimeoutException()
-        If res Is Nothing Then Return Nothing
+        If Not TypeOf res Is RegistryValueListResponse Then Return Nothing
 
         ' Only the names are returned. The kinds parsed into each description are dropped.
         Return (TryCast(res, RegistryValueListResponse).Descriptions).Select(Function(d) d.Name).ToArray()
