@@ -72,10 +72,12 @@ Namespace WinCE.MSP
 
         ''' <summary>
         ''' The length byte limits the payload to 255 bytes, and 0 gives an empty array.
-        ''' IndividualStatus is not read from source, so it stays 0.
+        ''' IndividualStatus is read from the status byte of source.
         ''' </summary>
         Private Sub New(ByVal source As Byte(), ByVal offset As Integer)
             Dim pl As Byte = source(offset + LEN_OFFSET)
+
+            IndividualStatus = source(offset + IND_STATUS_OFFSET)
 
             ' No range check is made, so bytes outside 0 to 3 become unnamed enum values.
             Position = CType(source(offset + FRAG_OFFSET), FragmentPosition)
