@@ -59,7 +59,7 @@ Friend NotInheritable Class FileAttributesCommand
             pos += 4
             itHigh = BitConverter.ToInt32(responseData, pos)
 
-            res.Size = itLow Or itHigh << 0
+            res.Size = (CLng(itLow) And &HFFFFFFFFL) Or (CLng(itHigh) << 32)
 
             pos += 4
             ' Each time is a 64-bit FILETIME. The offsets are 28 for creation, 36 for last access
