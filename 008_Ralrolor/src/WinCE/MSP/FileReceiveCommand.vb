@@ -117,7 +117,10 @@ Friend Class FileReceiveCommand
 
         ' CheckForError may leave an ErrorResponse here. Returning False then keeps that fragment
         ' out of the file.
-        If TypeOf Response Is ErrorResponse Then Return False
+        If TypeOf Response Is ErrorResponse Then
+            If m_writer IsNot Nothing Then m_writer.Close()
+            Return False
+        End If
 
         ' Byte 13 of the header holds the fragment position and byte 14 this fragment's data
         ' length. The data starts at offset 16.
@@ -135,7 +138,12 @@ Friend Class FileReceiveCommand
         ' The length is a single byte, so one fragment carries at most 255 data bytes.
         checkedLenght = responseData(14)
 
-        m_writer.Write(responseData, pos, checkedLenght)
+        Try
+            m_writer.Write(responseData, pos, checkedLenght)
+        Catch
+            m_writer.Close()
+            Throw
+        End Try
         Select Case position
             Case MSP.Datapack.FragmentPosition.NotFragmented, MSP.Datapack.FragmentPosition.Last
                 ' The stream is closed only on the last or only fragment.
