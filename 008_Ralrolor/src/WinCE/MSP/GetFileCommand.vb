@@ -72,31 +72,36 @@ Friend NotInheritable Class GetFileCommand
         Dim checkedLenght As Byte
         Dim pos As Integer
 
-        CheckForError(responseData)
+        Try
+            CheckForError(responseData)
 
-        ' Byte 13 holds the fragment position and byte 14 the fragment length. The data starts at
-        ' offset 16.
-        Dim position As Datapack.FragmentPosition = CType(responseData(13), Datapack.FragmentPosition)
+            ' Byte 13 holds the fragment position and byte 14 the fragment length. The data starts at
+            ' offset 16.
+            Dim position As Datapack.FragmentPosition = CType(responseData(13), Datapack.FragmentPosition)
 
-        Select Case position
-            Case MSP.Datapack.FragmentPosition.First, MSP.Datapack.FragmentPosition.NotFragmented
-                ' File.Create truncates any existing destination. This command never checks for an
-                ' existing file.
-                m_writer = System.IO.File.Create(DestinationPath)
-            Case MSP.Datapack.FragmentPosition.Mid
-        End Select
+            Select Case position
+                Case MSP.Datapack.FragmentPosition.First, MSP.Datapack.FragmentPosition.NotFragmented
+                    ' File.Create truncates any existing destination. This command never checks for an
+                    ' existing file.
+                    m_writer = System.IO.File.Create(DestinationPath)
+                Case MSP.Datapack.FragmentPosition.Mid
+            End Select
 
-        pos = 16
-        ' A one-byte length limits each fragment to 255 data bytes.
-        checkedLenght = responseData(14)
+            pos = 16
+            ' A one-byte length limits each fragment to 255 data bytes.
+            checkedLenght = responseData(14)
 
-        m_writer.Write(responseData, pos, checkedLenght)
-        Select Case position
-            Case MSP.Datapack.FragmentPosition.NotFragmented, MSP.Datapack.FragmentPosition.Last
-                ' The stream is closed only on the last or only fragment, so fragments must arrive
-                ' in order.
-                m_writer.Close()
-        End Select
+            m_writer.Write(responseData, pos, checkedLenght)
+            Select Case position
+                Case MSP.Datapack.FragmentPosition.NotFragmented, MSP.Datapack.FragmentPosition.Last
+                    ' The stream is closed only on the last or only fragment, so fragments must arrive
+                    ' in order.
+                    m_writer.Close()
+            End Select
+        Catch
+            If m_writer IsNot Nothing Then m_writer.Close()
+            Throw
+        End Try
 
         Return True
     End Function
