@@ -165,14 +165,16 @@ Friend Class GetRegistryValueCommand
                     ' The UTF-16 block is split into strings at zero terminators, stepping two
                     ' bytes per character and skipping the two-byte terminator.
                     Dim tmp As Integer = pos
+                    Dim dataEnd As Integer = pos + checkedLenght
                     Do While True
                         tmp += 2
-                        If Convert.ToChar(responseData(tmp)) = ChrW(0) Then
+                        If tmp + 1 >= dataEnd Then Exit Do
+                        If BitConverter.ToChar(responseData, tmp) = ChrW(0) Then
                             Dim myitem As String = System.Text.Encoding.Unicode.GetString(responseData, pos, tmp - pos)
                             lst.Add(myitem)
                             tmp += 2
                             pos = tmp
-                            If pos >= checkedLenght Then Exit Do
+                            If pos >= dataEnd Then Exit Do
                         End If
                     Loop
                     .Value = lst.ToArray()
