@@ -199,7 +199,7 @@ Public Class WinCEDevice
                 Me.Directory.CreateDirectory(System.IO.Path.GetDirectoryName(remotePath))
             End If
 
-            If Not System.IO.Directory.Exists(System.IO.Path.GetDirectoryName(localPath)) Then
+            If System.IO.Path.GetDirectoryName(localPath) <> String.Empty AndAlso Not System.IO.Directory.Exists(System.IO.Path.GetDirectoryName(localPath)) Then
                 Throw New System.IO.DirectoryNotFoundException
             End If
 
@@ -245,6 +245,10 @@ Public Class WinCEDevice
             Exit Do
 
         Loop Until retryCount <= 0
+
+        If retryCount <= 0 Then
+            Throw New System.IO.IOException("Bad CRC on response")
+        End If
 
     End Sub
 
@@ -342,6 +346,10 @@ Public Class WinCEDevice
             Exit Do
 
         Loop Until retryCount <= 0
+
+        If retryCount <= 0 Then
+            Throw New System.IO.IOException("Bad CRC on response")
+        End If
 
     End Sub
 
