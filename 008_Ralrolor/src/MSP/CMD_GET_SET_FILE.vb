@@ -326,8 +326,8 @@ Friend Class CMD_GET_SET_FILE
                 Throw New Exception("Unexpected length of data payload, aborting")
             End If
             i = 0
-            ' Holds DataLength+1 bytes, and the last byte stays zero.
-            ReDim data(_Rsp_DataLength - 1 + 1)
+            ' Holds the DataLength data bytes.
+            ReDim data(_Rsp_DataLength - 1)
             While i < _Rsp_DataLength
                 data(i) = Response.Data(i + 8)
                 i += 1
