@@ -5,7 +5,7 @@ Imports System.Net.IPAddress
 Namespace MSP
 
 ''' <summary>
-''' Class implements the MSP COMMAND/RESPONSE 0x24, Measurement Simulation Mode.
+''' Class implements the MSP COMMAND/RESPONSE 0x05, Measurement Simulation Mode.
 ''' This class/command provides support for setting and retrieving the measure board 
 ''' simulation mode. The measure board has the ability to simulate all meas third module 
 ''' plane types in normal operation and can simulate any EVI or EAO configuration
