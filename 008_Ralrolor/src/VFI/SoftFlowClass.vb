@@ -781,9 +781,9 @@ Partial Friend Class SoftFlow
         value = 0
         For first = LowerBound To UpperBound - 1
             If GasMixtureProperties.GasComp(first).Selected Then 'Only select gasses are used
+                firstGas = SyncZFactorTables(GasMixtureProperties.GasComp(first).GasName)
                 For second = first + 1 To UpperBound
                     If GasMixtureProperties.GasComp(second).Selected Then 'Only select gasses are used
-                        firstGas = SyncZFactorTables(GasMixtureProperties.GasComp(first).GasName)
                         secondGas = SyncZFactorTables(GasMixtureProperties.GasComp(second).GasName)
                         Comp = GasMixtureProperties.GasComp(first).MolePct / 100
                         compm = GasMixtureProperties.GasComp(second).MolePct / 100
