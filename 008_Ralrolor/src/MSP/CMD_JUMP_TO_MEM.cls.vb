@@ -169,7 +169,7 @@ Friend Class CMD_JUMP_TO_MEM
         Command.Init()
         Command.Preamble1 = CMessage.EPreamble1.COMMAND                         'Byte, 
         Command.Preamble2 = CMessage.EPreamble2.EXTENDED_ADDRESSING             'Byte, 
-        Command.Length = 4                                                      'Byte, 
+        Command.Length = 0                                                      'Byte, 
         Command.SrceAddress = &HF0                                              'Byte, 
         Command.DestAddress = _Cmd_DestAddress.NetworkAddress                   'Byte,
         ' 35 is the index given in the header. Command2 and Command3 carry the operation and the
