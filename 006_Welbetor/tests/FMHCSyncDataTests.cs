@@ -82,5 +82,21 @@ namespace Welbetor.FM.FMHCSyncToolLib.Tests
 
             Assert.Equal(ErrorCode.NoSymbolFile, m_factory.CreateDTMData(Guid.NewGuid()).Read(dcf));
         }
+
+        [Fact]
+        public void EveryFieldMateDbValueGivenIsSet()
+        {
+            string record = Path.Combine(m_fieldMate.Work, "DeviceInfo.ini");
+            File.WriteAllLines(record, new[] { "[DeviceInfo]", "DBKey=K1", "Protocol=HART", "ManufacturerID=0x37", "DeviceType=0x51", "DeviceRevision=1",
+                                               "[Data]", "Value1=0,1,0,0C", "Value2=0,2,0,42C80000" });
+            using (var source = new CManagedFMDBDataParser())
+            using (var target = new CManagedFMDBDataParser())
+            {
+                Assert.Equal(ErrorCode.SuccessToReadFile, source.Read(record));
+                target.SetData(source.GetData(), 0);
+
+                Assert.Equal(2, target.GetData().Length);
+            }
+        }
     }
 }

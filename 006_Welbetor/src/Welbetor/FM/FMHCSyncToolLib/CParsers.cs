@@ -299,11 +299,11 @@ namespace Welbetor.FM.FMHCSyncToolLib
 
     public virtual void SetData(CManagedFMDBDataValue[] _dataArray, uint _ifactorySpecificMarker)
     {
-        // The managed array is converted to native pointers, and only the first pointer is
-        // written.
+        // The managed array is converted to native pointers, and each pointer is written.
         CFMDBDataValue** val = Module1.unmgdarray(_dataArray);
         // Only a marker of exactly 1 is passed as true; any other value counts as false.
-        Module1.WriteFMDB(this.m_dataParser, val[0], _ifactorySpecificMarker == 1U);
+        for (int _index = 0; _index < _dataArray.Length; ++_index)
+            Module1.WriteFMDB(this.m_dataParser, val[_index], _ifactorySpecificMarker == 1U);
     }
 
     public virtual CManagedFMDBDataValue[] GetValues(int _index, int _beginDataCode, int _endDataCode)
@@ -493,9 +493,9 @@ namespace Welbetor.FM.FMHCSyncToolLib
       CManagedUDtmDataValue[] _dataArray,
       uint _ifactorySpecificMarker)
     {
-      // As with FMDB, only a marker of exactly 1 is passed as true, and the array must not be
-      // empty.
-      Module1.WriteDNS(this.m_dataParser, _dataArray[0].GetUnManagedPointer(), _ifactorySpecificMarker == 1U);
+      // As with FMDB, each value is written, and only a marker of exactly 1 is passed as true.
+      for (int _index = 0; _index < _dataArray.Length; ++_index)
+        Module1.WriteDNS(this.m_dataParser, _dataArray[_index].GetUnManagedPointer(), _ifactorySpecificMarker == 1U);
     }
 
     public virtual CManagedUDtmDataValue[] GetValues(
