@@ -32,8 +32,8 @@ Public Class HandheldTests
 
     <Fact>
     Public Sub FileCopiedToTheHandheldComesBackTheSame()
-        ' 600 bytes go out in three fragments each way; 253 bytes are marked unfragmented but
-        ' still take two messages.
+        ' 600 bytes go out in three fragments each way; 253 bytes, just over one message, go out
+        ' as First and Last.
         dev.Directory.CreateDirectory("\copy")
         For Each size As Integer In {600, 253}
             Dim content(size - 1) As Byte
@@ -126,6 +126,7 @@ Public Class HandheldTests
         Assert.True(di.Exists)
         Assert.Equal("sub", di.Name)
         Assert.Equal(FileAttributes.Directory, di.Attributes)
+        Assert.True(New WinCE.DirectoryInfo(dev, "\").Exists)
         Assert.False(New WinCE.FileInfo(dev, "\info\none.txt").Exists)
     End Sub
 

@@ -295,11 +295,13 @@ static class Handheld
             ReplyOk(req);
             return;
         }
-        // Put file data, in order; a put whose path was refused keeps reporting the error.
+        // Put file data, in order; a put whose path was refused keeps reporting the error, and an
+        // unfragmented or last message ends the put, so data after it is refused.
         if (putFailed || putTarget == null) { ReplyError(req, lastError == 0 ? 6 : lastError); return; }
         byte position = (byte)(cmd2 & 0x03);
         using (var fs = new FileStream(putTarget, position == First || position == NotFragmented ? FileMode.Create : FileMode.Append))
             fs.Write(payload, 0, payload.Length);
+        if (position == NotFragmented || position == Last) putTarget = null;
         ReplyOk(req);
     }
 

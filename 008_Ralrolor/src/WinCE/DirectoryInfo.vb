@@ -17,8 +17,9 @@ Namespace WinCE
             If True Then
                 invalids = System.IO.Path.GetInvalidPathChars
                 ' The parent part is checked against invalid path characters. The last segment is
-                ' checked against the stricter invalid file name characters.
-                c = Enumerable.Intersect(invalids, System.IO.Path.GetDirectoryName(path)).Count
+                ' checked against the stricter invalid file name characters. The root has no parent
+                ' part.
+                c = Enumerable.Intersect(invalids, If(System.IO.Path.GetDirectoryName(path), String.Empty)).Count
                 If c > 0 Then Throw New ArgumentException
             End If
 
@@ -28,8 +29,9 @@ Namespace WinCE
                 If c > 0 Then Throw New ArgumentException
             End If
 
-            ' The parent folder must exist on the device before the attributes query is sent.
-            If owner.Directory.Exists(DevicePath.GetDirectoryName(path)) = False Then Throw New ArgumentException("Directory does not exist")
+            ' The parent folder must exist on the device before the attributes query is sent. The
+            ' root has no parent folder.
+            If DevicePath.GetDirectoryName(path) IsNot Nothing AndAlso owner.Directory.Exists(DevicePath.GetDirectoryName(path)) = False Then Throw New ArgumentException("Directory does not exist")
 
             Dim params As New MSP.FileAttributesCommand(path)
             Dim response = owner.Agent.SendData(params)

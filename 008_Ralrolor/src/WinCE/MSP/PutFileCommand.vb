@@ -140,9 +140,9 @@ Friend NotInheritable Class PutFileCommand
                 If Me.m_firstDatapack Then
                     Me.m_file = System.IO.File.OpenRead(Me.SourcePath)
                     Me.m_toSend = Me.m_file.Length
-                    ' A file of 255 bytes or less is marked NotFragmented; a longer file starts
-                    ' with First.
-                    If Me.m_toSend <= 255 Then
+                    ' A file that fits one data message (251 bytes or less) is marked
+                    ' NotFragmented; a longer file starts with First.
+                    If Me.m_toSend <= 251 Then
                         position = Datapack.FragmentPosition.NotFragmented
                     Else
                         position = Datapack.FragmentPosition.First
@@ -178,8 +178,7 @@ Friend NotInheritable Class PutFileCommand
                 ' Only the bytes actually read are subtracted.
                 Me.m_toSend -= res
                 ' On Last, or once the whole file has been read, the file is closed and LastSent
-                ' is set, so the next call returns Nothing. A file of 252 to 255 bytes is marked
-                ' NotFragmented but still needs a Last message for its rest.
+                ' is set, so the next call returns Nothing.
                 If position = Datapack.FragmentPosition.Last OrElse Me.m_toSend <= 0 Then
                     Me.m_file.Close()
                     Me.m_file = Nothing
