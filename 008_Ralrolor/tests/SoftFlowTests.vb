@@ -26,6 +26,8 @@ Public Class SoftFlowTests
         Near(14.69594, 101.325 * s.ConvertPressureUnits(s.glb_strPressUnits, "PSIA"))
         Near(9.982323, 10 * s.ConvertPressureUnits(s.glb_strdPUnits, "INH2O@4C"))
         Near(80.33, s.UserTempToStandardTemp(300))
+        ' A water column written with no temperature converts as at 20 °C, as source and as target.
+        Assert.Equal(s.ConvertPressureUnits("INH2O@20C", "PSIA"), s.ConvertPressureUnits("INH2O", "PSIA"))
     End Sub
 
     <Fact>

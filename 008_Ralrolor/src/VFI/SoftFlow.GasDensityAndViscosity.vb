@@ -53,7 +53,7 @@ Partial Friend Class SoftFlow
             K_Index = 13
             Do While (K_Index <= 58)
                 TempBni = fcnComposition(K_Index)
-                TempBn = bnTable(K_Index)
+                TempBn = cnTable(K_Index)
                 TempK = knTable(K_Index)
                 TempA = bnTable(K_Index)
                 TempM = StatePar(K_Index, 5) ' M goes into the or T part of generalized equation

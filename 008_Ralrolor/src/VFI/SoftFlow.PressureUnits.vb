@@ -202,7 +202,7 @@ Partial Friend Class SoftFlow
             ' Source is centimetres of water at 20C. A change of water temperature scales by a
             ' factor near 1, for example 100 × 0.99823 = 99.823 cmWC at 4C. A change of length
             ' unit at the same temperature is exact: × 10 to mm and × 0.39370078 to inches.
-            Case "CMWC@20C", "CMH2O@ 20C"
+            Case "CMWC", "CMH2O", "CMWC@20C", "CMH2O@ 20C"
                 Select Case cTo
                     Case "ATM"
                         ConversionFactor = 0.00096610095
@@ -374,7 +374,7 @@ Partial Friend Class SoftFlow
                 End Select
             ' Source is inches of water at 20C. 1 inch of the same column is 2.54 cm or 25.4 mm,
             ' the values used for the 20C targets.
-            Case "INWC@20C", "INH2O@ 20C", "INH2O@20C"
+            Case "INWC", "INH2O", "INWC@20C", "INH2O@ 20C", "INH2O@20C"
                 Select Case cTo
                     Case "ATM"
                         ConversionFactor = 0.0024538964
@@ -675,7 +675,7 @@ Partial Friend Class SoftFlow
                 End Select
             ' Source is millimetres of water at 20C. 1 mm of the same column is 0.1 cm or 1 / 25.4
             ' = 0.03937008 inch.
-            Case "MMWC@20C", "MMH2O@ 20C"
+            Case "MMWC", "MMH2O", "MMWC@20C", "MMH2O@ 20C"
                 Select Case cTo
                     Case "ATM"
                         ConversionFactor = 9.661009E-05
