@@ -341,7 +341,7 @@ namespace MDT_Config
         {
             _stopThreads = true;
             mcomm.PortClose();
-            Close();
+            base.OnClosed(e);
         }   // end of OnClosed() )
 
         // we want to set the present DP as the offset
@@ -361,11 +361,11 @@ namespace MDT_Config
 
         private void OnClickApplyAbsOffset(object sender, RoutedEventArgs e)
         {
-            // The text is parsed with the current culture. Empty or non-numeric text throws here,
-            // outside the try block below.
-            f_absoffset = Convert.ToSingle(textBox_absoffset.Text);
+            // The text is parsed with the current culture. Empty or non-numeric text is reported
+            // like a failed offset.
             try
             {
+                f_absoffset = Convert.ToSingle(textBox_absoffset.Text);
                 abs_sensor.OffsetTo(f_absoffset);
             }
             catch (Exception ex)
@@ -376,9 +376,9 @@ namespace MDT_Config
 
         private void OnClickApplyTempOffset(object sender, RoutedEventArgs e)
         {
-            f_tempoffset = Convert.ToSingle(textBox_tempoffset.Text);
             try
             {
+                f_tempoffset = Convert.ToSingle(textBox_tempoffset.Text);
                 temp_sensor.OffsetTo(f_tempoffset);
             }
             catch (Exception ex)
@@ -461,9 +461,17 @@ namespace MDT_Config
 
         private void OnClickSetDPDamp(object sender, RoutedEventArgs e)
         {
-            // This parse also sits outside the try block. An index of 1 selects Smart, and any
-            // other index, including -1 for no selection, selects Exponential.
-            f_dpdamptime = Convert.ToSingle(textBox_dpdamp.Text);
+            // Empty or non-numeric text is reported and nothing is set. An index of 1 selects
+            // Smart, and any other index, including -1 for no selection, selects Exponential.
+            try
+            {
+                f_dpdamptime = Convert.ToSingle(textBox_dpdamp.Text);
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(ex.Message);
+                return;
+            }
             i_dpfilter = comboBox_dpdamp.SelectedIndex;
 
             if (i_dpfilter == 1)    // smart
@@ -496,7 +504,15 @@ namespace MDT_Config
 
         private void OnClickSetAbsDamp(object sender, RoutedEventArgs e)
         {
-            f_absdamptime = Convert.ToSingle(textBox_absdamp.Text);
+            try
+            {
+                f_absdamptime = Convert.ToSingle(textBox_absdamp.Text);
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(ex.Message);
+                return;
+            }
             i_absfilter = comboBox_absdamp.SelectedIndex;
 
             if (i_absfilter == 1)    // smart
@@ -527,7 +543,15 @@ namespace MDT_Config
 
         private void OnClickSetTempDamp(object sender, RoutedEventArgs e)
         {
-            f_tempdamptime = Convert.ToSingle(textBox_tempdamp.Text);
+            try
+            {
+                f_tempdamptime = Convert.ToSingle(textBox_tempdamp.Text);
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(ex.Message);
+                return;
+            }
             i_tempfilter = comboBox_tempdamp.SelectedIndex;
 
             if (i_tempfilter == 1)    // smart
