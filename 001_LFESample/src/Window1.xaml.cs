@@ -525,6 +525,8 @@ namespace LFE_Sample
 			// handler parses that back to the same value.
 			textBox_hum.Text = f_hum.ToString("0.#####E+0");
 
+			vflow.Equation = (Ralrolor.VFI.FlowCalculator.EEquation)comboBox_Equation.SelectedIndex;       // put the index in calculator property
+
 			// update coefficients based on selected equation
 			if (comboBox_Equation.SelectedIndex == 0)
 			{
