@@ -31,7 +31,8 @@ Namespace WinCE
 
             ' The parent folder must exist on the device before the attributes query is sent. The
             ' root has no parent folder.
-            If DevicePath.GetDirectoryName(path) IsNot Nothing AndAlso owner.Directory.Exists(DevicePath.GetDirectoryName(path)) = False Then Throw New ArgumentException("Directory does not exist")
+            Dim parent As String = DevicePath.GetDirectoryName(path)
+            If parent IsNot Nothing AndAlso owner.Directory.Exists(parent) = False Then Throw New ArgumentException("Directory does not exist")
 
             Dim params As New MSP.FileAttributesCommand(path)
             Dim response = owner.Agent.SendData(params)
